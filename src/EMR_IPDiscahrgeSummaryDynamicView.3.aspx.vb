@@ -2,7 +2,7 @@ Imports System.Web
 
 Imports System.Web.UI
 Imports Cylaza.Sysatro.CAS.Domain
-Imports CylazaFx40.Sysatro.CAS.Core
+Imports Cylaza.Sysatro.CAS.Core
 
 Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
     Inherits System.Web.UI.Page

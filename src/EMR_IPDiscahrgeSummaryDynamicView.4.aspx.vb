@@ -1,5 +1,4 @@
 Imports Cylaza.Sysatro.CAS.Domain
-Imports CylazaFx40.Sysatro.CAS.Domain
 
 Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
     Inherits System.Web.UI.Page

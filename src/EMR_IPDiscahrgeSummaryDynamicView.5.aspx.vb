@@ -1,5 +1,5 @@
-Imports Cylaza.Mediware.CAS.Core
-Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Sysatro.CAS.Domain
 Imports System.Security.Cryptography
 Imports System.Web.Script.Serialization
 Imports System.Web
@@ -9,8 +9,7 @@ Imports System.Data.OleDb
 Imports System.Data.SqlClient
 
 Imports System.Configuration
-Imports System.Drawing
-Imports Cylaza.Mediware.PdfGenerator
+Imports Cylaza.Sysatro.PdfGenerator
 
 Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
     Inherits System.Web.UI.Page

@@ -7,7 +7,6 @@ Imports System.Web.UI
 Imports System.Web.Services
 Imports Cylaza.Sysatro.CAS.Domain
 Imports System.Web.UI.WebControls.WebControl
-Imports CylazaFx40.Sysatro.CAS.Domain
 Imports Cylaza.Sysatro.PdfGenerator
 #End Region
 

@@ -1,0 +1,1 @@
+-- Schema of the EMR tables the discharge summary page reads (PostgreSQL 15).

@@ -1,0 +1,19 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+
+    Public Class ClinicalSummaryBLL
+
+        Public Function ClinicalSummaryTemplate() As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetClinicalSummary(ByVal ipNo As String, ByVal doCode As String, ByVal ptNo As String, ByVal cvSlno As String, ByVal opnKey As String) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+        Public Function GetSurgeryDetails(ByVal ipNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal otNoteCode As String, ByVal otDate As Object) As DataTable
+            Throw New NotImplementedException()
+        End Function
+
+    End Class
+
+End Namespace

@@ -1,0 +1,14 @@
+Namespace Cylaza.Sysatro.CAS.Domain
+
+    Public Class PrintTable
+
+        Public Property HeaderRowStyle As String
+        Public Property TableStyle As String
+        Public Property ItemRowStyle As String
+        Public Property HeaderDefaultCellStyle As String
+        Public Property ItemDefaultCellStyle As String
+        Public Property Fields As New List(Of PrintField)
+
+    End Class
+
+End Namespace
