@@ -1,1 +1,14 @@
--- Schema of the EMR tables the discharge summary page reads (PostgreSQL 15).
+-- Schema of the EMR tables that the discharge summary page reads (PostgreSQL 15).
+-- Loaded by start.sh into a new database; no sample rows.
+
+-- ==== Data layer I: hospital, doctors, settings, rights, portal, billing, patients, admissions ====
+
+-- ==== end of Data layer I ====
+
+-- ==== Data layer II: discharge summaries ====
+
+-- ==== end of Data layer II ====
+
+-- ==== Data layer III: clinical data ====
+
+-- ==== end of Data layer III ====
