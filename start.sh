@@ -72,7 +72,7 @@ EOF
     echo $! > "$RUN/fastcgi.pid"
     nginx -c "$RUN/nginx/nginx.conf"
     for _ in $(seq 120); do
-        curl -s -o /dev/null "http://127.0.0.1:$EMR_PORT/Login.aspx" && break
+        curl -sf -o /dev/null "http://127.0.0.1:$EMR_PORT/Login.aspx" && break
         sleep 0.5
     done
     echo "EMR site: http://127.0.0.1:$EMR_PORT/EMR/IPDiscahrgeSummaryDynamicView.aspx"
