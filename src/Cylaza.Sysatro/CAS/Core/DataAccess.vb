@@ -1,0 +1,39 @@
+Imports Npgsql
+
+Namespace Cylaza.Sysatro.CAS.Core
+
+    ' The connection plumbing the BLLs share: the "EMR" connection string of web.config,
+    ' parameterized queries whose values are @p0, @p1, ... in the order given.
+    Public Class DataAccess
+
+        Public Shared Function OpenConnection() As NpgsqlConnection
+            Dim con As New NpgsqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("EMR").ConnectionString)
+            con.Open()
+            Return con
+        End Function
+
+        Private Shared Function NewCommand(ByVal con As NpgsqlConnection, ByVal sql As String, ByVal args() As Object) As NpgsqlCommand
+            Dim cmd As New NpgsqlCommand(sql, con)
+            For i As Integer = 0 To args.Length - 1
+                cmd.Parameters.AddWithValue("p" & i, If(args(i), DBNull.Value))
+            Next
+            Return cmd
+        End Function
+
+        Public Shared Function GetDataTable(ByVal sql As String, ParamArray args() As Object) As DataTable
+            Dim dt As New DataTable()
+            Using con As NpgsqlConnection = OpenConnection(), da As New NpgsqlDataAdapter(NewCommand(con, sql, args))
+                da.Fill(dt)
+            End Using
+            Return dt
+        End Function
+
+        Public Shared Function ExecuteNonQuery(ByVal sql As String, ParamArray args() As Object) As Integer
+            Using con As NpgsqlConnection = OpenConnection(), cmd As NpgsqlCommand = NewCommand(con, sql, args)
+                Return cmd.ExecuteNonQuery()
+            End Using
+        End Function
+
+    End Class
+
+End Namespace
