@@ -9,6 +9,10 @@
 
 -- ==== end of Data layer II ====
 
+-- ==== Data layer II b: discharge summary templates, units, notes, files ====
+
+-- ==== end of Data layer II b ====
+
 -- ==== Data layer III: clinical data ====
 
 -- ==== end of Data layer III ====
