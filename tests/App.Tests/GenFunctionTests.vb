@@ -1,0 +1,73 @@
+Imports Cylaza.Sysatro.CAS.Domain
+
+' Rules of GenFunction that the page's output rests on, called directly.
+Public Class GenFunctionTests
+
+    <Fact>
+    Public Sub DateStringsIgnoreTheServerCulture()
+        Dim saved = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            ' German writes "." for "/" and has no AM/PM designator: the page's formats must not follow it.
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim g As New GenFunction
+            Dim d As New Date(2024, 3, 5, 14, 7, 9)
+            Assert.Equal("05/03/2024", g.GetDateString(d, "dd/MM/yyyy"))
+            Assert.Equal("05/03/2024 02:07:09 PM", g.GetDateString(d, "dd/MM/yyyy hh:mm:ss tt"))
+            Assert.Equal("05/03/2024 09:7:00 AM", g.GetDateString(New Date(2024, 3, 5, 9, 7, 0), "dd/MM/yyyy hh:m:ss tt"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = saved
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HmacOfAKnownInput()
+        Dim g As New GenFunction
+        ' RFC 4231 test case 2: key "Jefe".
+        Assert.Equal("5bdcc146bf60754e6a042426089575c75a003f089d2739839dec58b964ec3843", g.GetHMACSHA256("what do ya want for nothing?", "Jefe", True))
+        Assert.Equal("W9zBRr9gdU5qBCQmCJV1x1oAPwidJzmDnexYuWTsOEM=", g.GetHMACSHA256("what do ya want for nothing?", "Jefe", False))
+        ' The Page=DSAPI token of IP number IP-G1 (openssl dgst -sha256 -hmac ElAPISession).
+        Assert.Equal("44a700b3f9a99f7853e881811d76ee2a3754dec290c6a4d177f04216a1db99a1", g.GetHMACSHA256("IP-G1", "ElAPISession", True))
+    End Sub
+
+    <Fact>
+    Public Sub GenderWordOfTheStoredCode()
+        Dim g As New GenFunction
+        Assert.Equal("Male", g.GetGender("M"))
+        Assert.Equal("Female", g.GetGender("f"))
+        Assert.Equal("X", g.GetGender("X"))
+    End Sub
+
+    <Fact>
+    Public Sub TemplateParsing()
+        Dim g As New GenFunction
+        Dim html = "<div>[HospName]</div>" & vbLf &
+            "<!--PrintTable AdviceOnDischarge|background:#eee|width:100%|height:20px|font-weight:bold|padding:2px" & vbLf &
+            "  Sl#|No.|Y|width:5%|text-align:right" & vbCrLf &
+            "Medicine|Medicine" & vbLf &
+            "" & vbLf &
+            "Route|Route|N" & vbLf &
+            "-->" & vbLf &
+            "<!--PrintTable DisApproval|Horizontal-->[DisApproval]"
+        Dim list = g.GetPrintTable(html)
+        Assert.Equal(2, list.PrintTables.Count)
+        Assert.Null(list.GetPrintTable("[DivDocPanel]"))
+        Assert.Null(list.GetPrintTable("AdviceOnDischarge"))
+
+        Dim t = list.GetPrintTable("[AdviceOnDischarge]")
+        Assert.Equal({"background:#eee", "width:100%", "height:20px", "font-weight:bold", "padding:2px"},
+                     {t.HeaderRowStyle, t.TableStyle, t.ItemRowStyle, t.HeaderDefaultCellStyle, t.ItemDefaultCellStyle})
+        Assert.Equal({"Sl#", "Medicine", "Route"}, t.Fields.Select(Function(f) f.Id).ToArray())
+        Assert.Equal({True, True, False}, t.Fields.Select(Function(f) f.Visible).ToArray())
+        Dim sl = t.Fields(0)
+        Assert.Equal({"No.", "width:5%", "text-align:right"}, {sl.Title, sl.HeaderStyle, sl.ItemStyle})
+        Assert.Equal({"", ""}, {t.Fields(1).HeaderStyle, t.Fields(1).ItemStyle})
+
+        Dim a = list.GetPrintTable("[DisApproval]")
+        Assert.Equal("Horizontal", a.HeaderRowStyle)
+        Assert.Equal("", a.TableStyle)
+        Assert.Empty(a.Fields)
+
+        Assert.Empty(g.GetPrintTable("<p>no print tables</p>").PrintTables)
+    End Sub
+
+End Class
