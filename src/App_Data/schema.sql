@@ -64,6 +64,121 @@ CREATE TABLE discharge_summary (
 CREATE INDEX discharge_summary_ip ON discharge_summary (ip_no);
 CREATE INDEX discharge_summary_pt ON discharge_summary (pt_no);
 
+-- The panel of doctors printed on a summary: one row per (main doctor, doctor listed). The main doctor's
+-- own row has asst_do_code = do_code; his assistants follow with their own codes. docrank orders the
+-- main doctors (and LeftRight=Y splits them by its parity); leftright is the side chosen at entry.
+CREATE TABLE discharge_doctor (
+    ds_slno      bigint      NOT NULL,
+    do_code      varchar(20) NOT NULL,
+    asst_do_code varchar(20) NOT NULL,
+    docrank      integer     NOT NULL DEFAULT 0,
+    leftright    varchar(5)  NOT NULL DEFAULT 'LEFT',   -- LEFT / RIGHT
+    PRIMARY KEY (ds_slno, do_code, asst_do_code)
+);
+
+-- Final diagnoses of a summary; odn_report 1 marks a provisional ("?") diagnosis.
+CREATE TABLE discharge_diagnosis (
+    odn_slno   serial PRIMARY KEY,
+    ds_slno    bigint       NOT NULL,
+    icd_code   varchar(20)  NOT NULL,
+    icc_desc   varchar(300) NOT NULL,
+    odn_report integer      NOT NULL DEFAULT 0
+);
+
+-- A patient's recorded allergies.
+CREATE TABLE patient_allergy (
+    al_slno serial PRIMARY KEY,
+    pt_no   varchar(20)  NOT NULL,
+    meddesc varchar(300) NOT NULL
+);
+
+-- Surgeries written on a summary.
+CREATE TABLE discharge_surgery (
+    sg_slno       serial PRIMARY KEY,
+    ds_slno       bigint       NOT NULL,
+    surgdate      timestamp,
+    surgname      varchar(300) NOT NULL,
+    speciality    varchar(100),
+    operfindings  text,
+    description   text,
+    postoperdiagn text
+);
+
+-- Medicines advised on discharge; multidosemark 'Y': the doses are in discharge_medicine_dose.
+CREATE TABLE discharge_medicine (
+    md_slno        serial PRIMARY KEY,
+    ds_slno        bigint       NOT NULL,
+    itemcode       varchar(20)  NOT NULL,
+    brand_name     varchar(200) NOT NULL,
+    dsc_medicine   varchar(200),                     -- generic name
+    multidosemark  char(1)      NOT NULL DEFAULT 'N',
+    uomalias       varchar(20),
+    vsn_qty        numeric      NOT NULL DEFAULT 0,  -- dose
+    frequency      varchar(50),
+    route          varchar(50),
+    dsn_days       integer      NOT NULL DEFAULT 0,
+    periodtypedesc varchar(20),
+    dsn_number     numeric      NOT NULL DEFAULT 0,  -- quantity
+    remarks        varchar(300)
+);
+
+CREATE TABLE discharge_medicine_dose (
+    ds_slno             bigint      NOT NULL,
+    itemcode            varchar(20) NOT NULL,
+    dose_no             integer     NOT NULL,
+    itemmultidose       numeric     NOT NULL,
+    itemmultifreq       varchar(50),
+    itemmultiperiod     integer,
+    itemmultiperioddays varchar(20),
+    PRIMARY KEY (ds_slno, itemcode, dose_no)
+);
+
+-- Other advice (items outside the pharmacy list), printed when the summary has no advice text.
+CREATE TABLE discharge_other_advice (
+    ds_slno           bigint       NOT NULL,
+    othitemslno       integer      NOT NULL,
+    othmedname        varchar(200),
+    othdosage         numeric      NOT NULL DEFAULT 0,
+    othfreq           varchar(50),
+    othroute          varchar(50),
+    othremark         varchar(300),
+    othperiod         integer      NOT NULL DEFAULT 0,
+    othperiodtypedesc varchar(20),
+    PRIMARY KEY (ds_slno, othitemslno)
+);
+
+-- Death record of an admission; do_code is the doctor who declared the death.
+CREATE TABLE death_detail (
+    pt_no                varchar(20) NOT NULL,
+    ip_no                varchar(20) NOT NULL,
+    drc_type             text,                          -- immediate cause
+    drc_antecedent_cause text,
+    drc_underlying_cause text,
+    do_code              varchar(20),
+    PRIMARY KEY (pt_no, ip_no)
+);
+
+-- Medico-legal case register.
+CREATE TABLE mlc_register (
+    mlcslno varchar(20) PRIMARY KEY,
+    pt_no   varchar(20) NOT NULL,
+    ip_no   varchar(20) NOT NULL
+);
+
+-- Staff who are not doctors (a summary prepared by an employee: dsc_empprepared = 'Y').
+CREATE TABLE employee (
+    emp_code varchar(20)  PRIMARY KEY,
+    emp_name varchar(100) NOT NULL
+);
+
+-- The print template file (under html/) of a department and speciality.
+CREATE TABLE dept_html_format (
+    dp_code          varchar(20)  NOT NULL,
+    sp_code          varchar(20)  NOT NULL,
+    ddc_htmlfilename varchar(200) NOT NULL,
+    PRIMARY KEY (dp_code, sp_code)
+);
+
 -- ==== end of Data layer II ====
 
 -- ==== Data layer II b: discharge summary templates, units, notes, files ====
