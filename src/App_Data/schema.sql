@@ -296,6 +296,10 @@ CREATE TABLE dept_html_format (
     PRIMARY KEY (dp_code, sp_code)
 );
 
+-- Emergency numbers printed in the footer of a summary without a print template.
+ALTER TABLE department ADD COLUMN emergency varchar(50), ADD COLUMN departmentphone varchar(50);
+ALTER TABLE hospital ADD COLUMN cpc_dsfootertext text, ADD COLUMN emergency_phno varchar(50);
+
 -- ==== end of Data layer II ====
 
 -- ==== Data layer II b: discharge summary templates, units, notes, files ====

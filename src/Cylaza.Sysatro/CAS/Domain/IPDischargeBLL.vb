@@ -35,12 +35,12 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ' The summary's one header row: every column of discharge_summary, the admission date, and the
         ' prepared / signed / approved doctors and the senior resident resolved from the doctor master.
         Public Function LoadDischargeSummary(ByVal ptNo As String, ByVal ipNo As String, ByVal dsSlNo As Long, ByVal surgeon As Boolean) As DataTable
-            Return Query("SELECT s.*, a.admitdate AS ipd_date," &
+            Return Query("SELECT s.*, a.ipd_admitdate AS ipd_date," &
                          " pd.doc_name AS prepareddrname, pd.doc_qual AS prepareddrqual, pd.dt_code AS prepareddrdtcode, pd.doc_regno AS preparedregno," &
                          " sd.doc_name AS signeddrname, sd.doc_qual AS signeddrqual, sd.dt_code AS signeddrdtcode, sd.doc_regno AS signedregno," &
                          " ad.doc_name AS approveddrname, ad.doc_qual AS approveddrqual, ad.dt_code AS approveddrdtcode, ad.doc_regno AS approvedregno," &
                          " sr.doc_name AS seniorresdrname" &
-                         " FROM discharge_summary s JOIN admission a ON a.ip_no = s.ip_no" &
+                         " FROM discharge_summary s JOIN inpatient a ON a.ip_no = s.ip_no" &
                          " LEFT JOIN doctor pd ON pd.do_code = s.preparedcode AND s.dsc_empprepared <> 'Y'" &
                          " LEFT JOIN doctor sd ON sd.do_code = s.signedcode" &
                          " LEFT JOIN doctor ad ON ad.do_code = s.approvedcode" &
@@ -90,8 +90,9 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return Query("SELECT p.emergency, p.departmentphone FROM doctor d JOIN department p ON p.dp_code = d.dp_code WHERE d.do_code = @p0", doCode)
         End Function
 
+        ' The footer text and emergency number of the signed-in user's hospital.
         Public Function GetEmergencyContactNo() As DataTable
-            Return Query("SELECT cpc_dsfootertext, emergency_phno FROM hospital_settings")
+            Return Query("SELECT cpc_dsfootertext, emergency_phno FROM hospital WHERE mh_code = @p0", System.Web.HttpContext.Current.Session("HoCode"))
         End Function
 
         Public Function LoadDischargeDiagnosis(ByVal ptNo As String, ByVal dsSlNo As Long, ByVal icdType As String) As DataTable
