@@ -120,7 +120,7 @@ Public Class IPDischargeTests
         Panel(ds, p & "DR", p & "B", 1, "LEFT")
         Panel(ds, p & "G", p & "G", 2, "RIGHT")
         Panel(ds, p & "X", p & "X", 3, "LEFT")
-        Dim site = Global.Site.SignedIn(p & "H")
+        Dim web = Site.SignedIn(p & "H")
         Dim url = "Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR"
         Dim layouts = New Dictionary(Of String, String()) From {
             {"", {"ABD", "G"}},                ' the sides stored with the panel
@@ -128,7 +128,7 @@ Public Class IPDischargeTests
             {"&LeftRight=Y", {"G", "ABD"}},    ' even rank left, odd rank right
             {"&DeptOnly=Y", {"ABD", ""}}}      ' only the summary doctor's department, all left
         For Each kv In layouts
-            Dim html = site.Page(url & kv.Key)
+            Dim html = web.Page(url & kv.Key)
             Dim left = Part(html, "id='TblDoctor'", "id='TblDoctorRight'")
             Dim right = Part(html, "id='TblDoctorRight'", "</table>")
             For Each d In {"Alpha Main", "Beta Asst", "Gamma Main", "Delta Main"}
@@ -144,7 +144,7 @@ Public Class IPDischargeTests
         System.IO.File.WriteAllText(path, "<html><body>x<!--PrintTable DivDocPanel|OUR DOCTORS" & vbLf & "SpecName|||" & vbLf & "Doctor|||" & vbLf & "-->[DivDocPanel]</body></html>")
         Dim panelHtml As String
         Try
-            panelHtml = site.Page(url & "&PanelType=Y")
+            panelHtml = web.Page(url & "&PanelType=Y")
         Finally
             System.IO.File.Delete(path)
         End Try
