@@ -1,0 +1,114 @@
+' Data layer I (issue 3) through the page: hospital header, patient table, doctor's department,
+' hospital settings, menu rights, portal user, digital-bill flag, scanned file path.
+' Each test uses its own prefix for every code it inserts.
+Public Class DataLayerITests
+
+    Private Const Denied As String = "No Rights to access Discharge summary"
+
+    ' A summary of admission <p>IP (patient <p>PT, doctor <p>DR) written in hospital mhCode; returns the page query.
+    Private Shared Function Summary(ByVal p As String, ByVal mhCode As String, Optional ByVal ipNo As String = Nothing) As String
+        ipNo = If(ipNo, p & "IP")
+        Dim ds = Site.Scalar("INSERT INTO discharge_summary (ip_no, pt_no, do_code, dsc_mhcode) VALUES (@p0, @p1, @p2, @p3) RETURNING ds_slno", ipNo, p & "PT", p & "DR", mhCode)
+        Return "Pt_No=" & p & "PT&IpNo=" & ipNo & "&DoCode=" & p & "DR&DsSlno=" & ds
+    End Function
+
+    Private Shared Sub Right(ByVal mhCode As String, ByVal userCode As String)
+        Site.Exec("INSERT INTO menu VALUES ('ALLOW_ACCESS_SUMMARY', 'DS', 'S') ON CONFLICT DO NOTHING")
+        Site.Exec("INSERT INTO user_menu VALUES (@p0, @p1, 'ALLOW_ACCESS_SUMMARY')", mhCode, userCode)
+    End Sub
+
+    <Fact>
+    Public Sub SummaryShowsTheHospitalHeaderAndThePatientTable()
+        Const p = "L1V"
+        Seed.Hospital(p & "H", "St Mary Hospital", digitalBill:="Y")
+        Site.Exec("UPDATE hospital SET MHC_LOADHOSPHEADINDS = 'Y', MHC_ADDRESS3 = 'Kerala', MHC_ADDRESS4 = 'India' WHERE MH_CODE = @p0", p & "H")
+        Seed.Doctor(p & "DR", p & "H")
+        Seed.Patient(p & "PT", "ravi kumar", "M", New Date(1980, 5, 1), "ravi@mail.test", "9847012345")
+        Seed.Admission(p & "IP", p & "PT", p & "DR", p & "H")
+        Site.Exec("INSERT INTO scanned_file_path VALUES (@p0, 'http://files.test/scans')", p & "PT")
+        Dim q = Summary(p, p & "H")
+        Site.Exec("INSERT INTO discharge_file (pt_no, ds_slno, filetype, ftpfilename) VALUES (@p0, @p1, 'Image', 'xray.jpg')", p & "PT", CLng(q.Substring(q.LastIndexOf("=") + 1)))
+
+        Dim html = Site.SignedIn(p & "H").Page(q & "&DispDDate=Y&MLC=Y")
+
+        For Each s In {"St Mary Hospital", "Main Road<br/> Kochi<br/> Kerala<br/> India<br/>Phone : 0484 111222<br/> Email : info@hosp.test",
+                       "DEPARTMENT OF GENERAL MEDICINE", "Male / 43 Years", "RAVI KUMAR", "0484 222333", "House 1", "Street 2,Town 3",
+                       "01/03/2024 10:30:00 AM", "06/03/2024 10:30:00 AM", "9847012345", "Ward A / B-12",
+                       "id=""hdnDigitalBill"" type=""hidden"" value=""Y""", "<img src='http://files.test/scans/DischargeSummaryFiles/" & p & "PT//xray.jpg'"}
+            Assert.Contains(s, html)
+        Next
+    End Sub
+
+    ' The summary's hospital heads it (mhCode), the signed-in one heads the side panel (no mhCode);
+    ' the department is that of the summary's doctor (Criteria DoCode), not of the hospital's first doctor.
+    <Fact>
+    Public Sub HeaderHospitalAndDepartmentFollowTheSummary()
+        Const p = "L1C"
+        Seed.Hospital(p & "H", "Signed In Hospital")
+        Site.Exec("UPDATE hospital SET MHC_LOADHOSPHEADINDS = 'Y' WHERE MH_CODE = @p0", p & "H")
+        Seed.Hospital(p & "C", "Riverside Clinic", type:="C")
+        Seed.Doctor(p & "A", p & "C", deptHeading:="OTHER UNIT")
+        Seed.Doctor(p & "DR", p & "C", deptHeading:="NEPHROLOGY UNIT")
+        Seed.Patient(p & "PT")
+        Seed.Admission(p & "IP", p & "PT", p & "DR", p & "C")
+        Dim q = Summary(p, p & "C")
+        Dim s = Site.SignedIn(p & "H")
+
+        Dim html = s.Page(q)
+        Assert.Contains("Riverside Clinic", html)
+        Assert.DoesNotContain("Signed In Hospital", html)
+        Assert.Contains("NEPHROLOGY UNIT", html)
+        Assert.DoesNotContain("OTHER UNIT", html)
+
+        html = s.Page(q & "&SidePanel=Y")
+        Assert.Contains("Signed In Hospital", html)
+        Assert.Contains("NEPHROLOGY UNIT", html)
+        Assert.DoesNotContain("OTHER UNIT", html)
+    End Sub
+
+    ' DS-access-from: an admission before it needs the ALLOW_ACCESS_SUMMARY right in the signed-in hospital.
+    <Fact>
+    Public Sub AdmissionBeforeDsAccessFromNeedsTheAccessRight()
+        Const p = "L1R"
+        Seed.Hospital(p & "H", dsAccessFrom:=New Date(2024, 6, 1))
+        Seed.Hospital(p & "O")
+        Seed.Doctor(p & "DR", p & "H")
+        Seed.Patient(p & "PT")
+        Seed.Admission(p & "IP", p & "PT", p & "DR", p & "H", New Date(2024, 5, 31, 23, 0, 0))
+        Seed.Admission(p & "IN", p & "PT", p & "DR", p & "H", New Date(2024, 6, 1, 8, 0, 0))
+        Right(p & "H", "WITHRIGHT")
+        Right(p & "O", "ELSEWHERE")
+        Dim before = Summary(p, p & "H")
+        Dim after = Summary(p, p & "H", p & "IN")
+
+        Assert.Contains(Denied, Site.SignedIn(p & "H", "NORIGHT").Page(before))
+        Assert.Contains(Denied, Site.SignedIn(p & "H", "ELSEWHERE").Page(before))
+        Dim html = Site.SignedIn(p & "H", "WITHRIGHT").Page(before)
+        Assert.DoesNotContain(Denied, html)
+        Assert.Contains("DISCHARGE SUMMARY</th>", html)
+        html = Site.SignedIn(p & "H", "NORIGHT").Page(after)
+        Assert.DoesNotContain(Denied, html)
+        Assert.Contains("DISCHARGE SUMMARY</th>", html)
+    End Sub
+
+    ' Page=DSAPI signs in the hospital's default portal user: his rights open an old summary.
+    <Fact>
+    Public Sub PortalLinkSignsInTheHospitalsDefaultPortalUser()
+        Const p = "L1P"
+        Seed.Hospital(p & "H", dsAccessFrom:=New Date(2030, 1, 1))
+        Seed.Hospital(p & "X")
+        Seed.All(p)
+        Site.Exec("INSERT INTO users VALUES (@p0, 'Portal')", p & "PU")
+        Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1)", p & "H", p & "PU")
+        Right(p & "H", p & "PU")
+        Dim q = Summary(p, p & "H")
+        Dim token = Uri.EscapeDataString(New Cylaza.Sysatro.CAS.Domain.GenFunction().GetHMACSHA256(p & "IP", "ElAPISession", True))
+
+        Dim html = New Site().Page("Page=DSAPI&HoCode=" & p & "H&Session=" & token & "&" & q)
+        Assert.DoesNotContain(Denied, html)
+        Assert.Contains("DISCHARGE SUMMARY</th>", html)
+        ' a hospital with no portal user: nothing is shown
+        Assert.DoesNotContain("DISCHARGE SUMMARY</th>", New Site().Page("Page=DSAPI&HoCode=" & p & "X&Session=" & token & "&" & q))
+    End Sub
+
+End Class
