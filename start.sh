@@ -20,9 +20,12 @@ as_postgres() { su postgres -s /bin/sh -c "$*"; }
 build() {
     dotnet build "$SITE/App.vbproj" -nologo -v:q
     dotnet build "$ROOT/stubs/SignIn/SignIn.vbproj" -nologo -v:q
-    [ -d node_modules ] || npm ci --no-audit --no-fund
-    mkdir -p "$SITE/jqueryui/js"
-    cp node_modules/jquery/dist/jquery.min.js "$SITE/jqueryui/js/"
+    [ -d node_modules/jquery-ui ] || npm ci --no-audit --no-fund
+    mkdir -p "$SITE/jqueryui/js" "$SITE/jqueryui/css/cupertino"
+    cp node_modules/jquery/dist/jquery.min.js node_modules/jquery-ui/dist/jquery-ui.min.js "$SITE/jqueryui/js/"
+    # jQuery UI's theme, at the path of the page's jQuery UI stylesheet link
+    cp node_modules/jquery-ui/dist/themes/base/jquery-ui.min.css "$SITE/jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css"
+    cp -r node_modules/jquery-ui/dist/themes/base/images "$SITE/jqueryui/css/cupertino/"
 }
 
 start_db() {
