@@ -39,12 +39,13 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return Execute("UPDATE discharge_summary SET dsn_printcount = @p1 WHERE ds_slno = @p0", dsSlNo, printCount) > 0
         End Function
 
-        ' Records the transfer serial on the admission's summary of that doctor; no serial, no change.
+        ' Records the transfer serial on the admission's summary of that doctor (not on a consultation
+        ' visit's summary, which has its own serial); no serial, no change.
         Public Function UpdateTrslno(ByVal trSlno As String, ByVal ipNo As String, ByVal doCode As String) As Boolean
             If trSlno & "" = "" Then
                 Return False
             End If
-            Return Execute("UPDATE discharge_summary SET tr_slno = CAST(@p0 AS bigint) WHERE ip_no = @p1 AND do_code = @p2", trSlno, ipNo, doCode) > 0
+            Return Execute("UPDATE discharge_summary SET tr_slno = CAST(@p0 AS bigint) WHERE ip_no = @p1 AND do_code = @p2 AND cv_slno IS NULL", trSlno, ipNo, doCode) > 0
         End Function
 
         ' The summary of the admission (newest first), chosen as IPDischargeBLL.GetDischargeDate chooses it:
