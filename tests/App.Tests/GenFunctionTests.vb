@@ -1,7 +1,55 @@
 Imports Cylaza.Sysatro.CAS.Domain
 
-' Rules of GenFunction that the page's output rests on, called directly.
+' Who may see a summary (job 3) through the page, and the GenFunction rules the page rests on.
 Public Class GenFunctionTests
+
+    ' A summary of admission <p>IP whose treatment section reads "Rest <p>"; returns the page query.
+    Private Shared Function SummaryQuery(ByVal p As String) As String
+        Seed.All(p)
+        IPDischargeTests.Template(p, "TREATMENT", "Treatment Given")
+        IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"treatment", "Rest " & p}})
+        Return "Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR"
+    End Function
+
+    <Fact>
+    Public Sub UnsignedVisitGoesToSignInAndBackToTheSummary()
+        Const p = "G6S"
+        Dim url = Site.PagePath & "?" & SummaryQuery(p)
+        Dim web As New Site()
+        Dim r = web.Get(url)
+        Assert.Equal("/Login.aspx", r.RequestMessage.RequestUri.AbsolutePath)
+        Dim returnUrl = System.Web.HttpUtility.ParseQueryString(r.RequestMessage.RequestUri.Query)("ReturnUrl")
+        Assert.Equal(url, returnUrl)
+        Assert.DoesNotContain("Rest " & p, r.Content.ReadAsStringAsync().Result)
+
+        r = web.Post("/Login.aspx", New Dictionary(Of String, String) From {{"UserCode", p & "U"}, {"UserName", "Tester"}, {"HoCode", p & "H"}, {"ReturnUrl", returnUrl}})
+        Assert.Equal(url, r.RequestMessage.RequestUri.PathAndQuery)
+        Assert.Contains("Rest " & p, r.Content.ReadAsStringAsync().Result)
+    End Sub
+
+    <Fact>
+    Public Sub DsApiTokenSignsThePortalUserInAndAWrongOneFails()
+        Const p = "G6A"
+        Dim query = SummaryQuery(p)
+        Site.Exec("INSERT INTO users VALUES (@p0, 'Portal user')", p & "U")
+        Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1)", p & "H", p & "U")
+        ' What another system sends: the hex HMAC-SHA256 of the IP number under the key "ElAPISession".
+        Dim token As String
+        Using h As New Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))
+            token = String.Concat(h.ComputeHash(Text.Encoding.UTF8.GetBytes(p & "IP")).Select(Function(b) b.ToString("x2")))
+        End Using
+        Dim api = "Page=DSAPI&HoCode=" & p & "H&" & query & "&Session="
+
+        Dim web As New Site()
+        Assert.Contains("Rest " & p, web.Page(api & token))
+        Assert.Contains("Rest " & p, web.Page(query))   ' the session now holds the portal user
+
+        Dim other As New Site()
+        Dim html = other.Page(api & token.Substring(1) & "0")
+        Assert.Contains("Authentication failed", html)
+        Assert.DoesNotContain("Rest " & p, html)
+        Assert.Equal("/Login.aspx", other.Get(Site.PagePath & "?" & query).RequestMessage.RequestUri.AbsolutePath)
+    End Sub
 
     <Fact>
     Public Sub DateStringsIgnoreTheServerCulture()
