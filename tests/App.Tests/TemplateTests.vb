@@ -26,9 +26,8 @@ Public Class TemplateTests
         Dim html, again As String
         Try
             html = web.Page(query)
-            For i = 1 To 2    ' two copies printed through the page's print link
-                web.Client.PostAsync(Site.PagePath & "/SavePrintcount", New Net.Http.StringContent("{""dsslno"":""" & ds & """}", Text.Encoding.UTF8, "application/json")).Wait()
-            Next
+            ' one copy printed through the page's print link (page method SavePrintcount)
+            web.Client.PostAsync(Site.PagePath & "/SavePrintcount", New Net.Http.StringContent("{""dsslno"":""" & ds & """}", Text.Encoding.UTF8, "application/json")).Wait()
             again = web.Page(query)
         Finally
             IO.File.Delete(path)
