@@ -25,7 +25,7 @@ Public Class TemplateTests
         Dim query = "Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR"
         Dim html, again As String
         Try
-            html = web.Page(query)
+            html = web.Page(query).Replace(vbCr, "")
             ' one copy printed through the page's print link (page method SavePrintcount)
             web.Client.PostAsync(Site.PagePath & "/SavePrintcount", New Net.Http.StringContent("{""dsslno"":""" & ds & """}", Text.Encoding.UTF8, "application/json")).Wait()
             again = web.Page(query)
@@ -39,8 +39,8 @@ Public Class TemplateTests
         ' [DivDocPanel]: caption, panel style and the visible fields in order; DocType is hidden.
         Assert.Contains("<div id='DstopPanel' style='font-weight:bold;margin-top:20px;' >DOCTORS OF G6T</div>", html)
         Assert.Contains("<div id='divDsDrPanel' style='width:61%'>", html)
-        Assert.Contains("<span style='color:#a1a1a1' ><b>Dr. Dr G6TDR </b></span>" & vbCrLf & " <br/>", html)
-        Assert.Contains("<span style='color:#a1a1a1'>Dr. Asha G6T </span>" & vbCrLf & " <br/>", html)
+        Assert.Contains("<span style='color:#a1a1a1' ><b>Dr. Dr G6TDR </b></span>" & vbLf & " <br/>", html)
+        Assert.Contains("<span style='color:#a1a1a1'>Dr. Asha G6T </span>" & vbLf & " <br/>", html)
         Assert.DoesNotContain("Junior G6T", html)
         ' [DisApproval]: horizontal layout, the caption's first part, the doctor; Qualification is hidden.
         Assert.Contains("<div id='Divprepared' style='width:40%;float:left;'>", html)
