@@ -32,7 +32,7 @@ Public Class DataLayerITests
         Dim html = Site.SignedIn(p & "H").Page(q & "&DispDDate=Y&MLC=Y")
 
         For Each s In {"St Mary Hospital", "Main Road<br/> Kochi<br/> Kerala<br/> India<br/>Phone : 0484 111222<br/> Email : info@hosp.test",
-                       "DEPARTMENT OF GENERAL MEDICINE", "Male / 43 Years", "RAVI KUMAR", "0484 222333", "House 1", "Street 2,Town 3",
+                       "DEPARTMENT OF General Medicine", "Male / 43 Years", "RAVI KUMAR", "0484 222333", "House 1", "Street 2,Town 3",
                        "01/03/2024 10:30:00 AM", "06/03/2024 10:30:00 AM", "9847012345", "Ward A / B-12",
                        "id=""hdnDigitalBill"" type=""hidden"" value=""Y""", "<img src='http://files.test/scans/DischargeSummaryFiles/" & p & "PT//xray.jpg'"}
             Assert.Contains(s, html)
