@@ -26,6 +26,7 @@ Public Class DataLayerITests
         Seed.Patient(p & "PT", "ravi kumar", "M", New Date(1980, 5, 1), "ravi@mail.test", "9847012345")
         Seed.Admission(p & "IP", p & "PT", p & "DR", p & "H")
         Site.Exec("INSERT INTO scanned_file_path VALUES (@p0, 'http://files.test/scans')", p & "PT")
+        Site.Exec("INSERT INTO doctor_settings VALUES (@p0, '', 'Y')", p & "DR")
         Dim q = Summary(p, p & "H")
         Site.Exec("INSERT INTO discharge_file (pt_no, ds_slno, filetype, ftpfilename) VALUES (@p0, @p1, 'Image', 'xray.jpg')", p & "PT", CLng(q.Substring(q.LastIndexOf("=") + 1)))
 
@@ -34,7 +35,8 @@ Public Class DataLayerITests
         For Each s In {"St Mary Hospital", "Main Road<br/> Kochi<br/> Kerala<br/> India<br/>Phone : 0484 111222<br/> Email : info@hosp.test",
                        "DEPARTMENT OF General Medicine", "Male / 43 Years", "RAVI KUMAR", "0484 222333", "House 1", "Street 2,Town 3",
                        "01/03/2024 10:30:00 AM", "06/03/2024 10:30:00 AM", "9847012345", "Ward A / B-12",
-                       "id=""hdnDigitalBill"" type=""hidden"" value=""Y""", "<img src='http://files.test/scans/DischargeSummaryFiles/" & p & "PT//xray.jpg'"}
+                       "id=""hdnDigitalBill"" type=""hidden"" value=""Y""", "id=""hdnDocSelEnable"" type=""hidden"" value=""Y""",
+                       "<img src='http://files.test/scans/DischargeSummaryFiles/" & p & "PT//xray.jpg'"}
             Assert.Contains(s, html)
         Next
     End Sub
