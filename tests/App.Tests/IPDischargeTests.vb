@@ -61,9 +61,12 @@ Public Class IPDischargeTests
         Panel(ds, p & "DR", p & "DR", 1, "LEFT")
         Panel(ds, p & "DR", p & "AS", 1, "LEFT")
 
+        Site.Exec("UPDATE hospital SET emergency_phno = '0484 999000' WHERE mh_code = @p0", p & "H")
+
         Dim html = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR")
 
         Assert.Contains("DISCHARGE SUMMARY", html)
+        Assert.Contains("For Emergency Please Contact : 0484 999000", html)
         For Each s In {"Final Diagnosis", "J18.1 - Lobar pneumonia", "<b>? ", "E11.9 - Diabetes mellitus", "Lobar pneumonia, resolved",
                        "Known Allergies", "Penicillin", "Surgeries Done", "02/03/2024", "Bronchoscopy",
                        "Present Illness", "Fever and cough for five days", "Hospital Course", "Improved on antibiotics",
@@ -101,6 +104,25 @@ Public Class IPDischargeTests
         For Each s In {"Cause Of Death", "Cardiac arrest", "Antecedent Cause", "Septicaemia", "Underlying Cause", "Diabetes", "Declared By", "Devi Declarer"}
             Assert.Contains(s, death)
         Next
+    End Sub
+
+    ' MLC=Y: the admission's MLC number and the department's emergency numbers; an admission not yet
+    ' discharged shows the discharge date written on its summary.
+    <Fact>
+    Public Sub MlcSummaryOfAnOpenAdmission()
+        Const p = "D2M"
+        Seed.All(p)
+        Site.Exec("UPDATE inpatient SET ipd_dischargedate = NULL WHERE ip_no = @p0", p & "IP")
+        Site.Exec("UPDATE department SET emergency = '0484 112112', departmentphone = '0484 300300' WHERE dp_code = @p0", "D" & p & "DR")
+        Site.Exec("INSERT INTO mlc_register VALUES ('MLC-77', @p0, @p1)", p & "PT", p & "IP")
+        Summary(p, New Dictionary(Of String, Object) From {{"disdate", New Date(2024, 3, 9, 14, 5, 0)}, {"approved", "Y"}})
+
+        Dim html = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&MLC=Y")
+
+        Assert.Contains("MLC No</td><td><strong>MLC-77</strong>", html)
+        Assert.Contains("Date of Discharge</td><td><strong>09/03/2024 02:05:00 PM</strong>", html)
+        Assert.Contains("In case of emergency please contact to : 0484 112112</span>", html)
+        Assert.Contains(" , Department phone : 0484 300300</span>", html)
     End Sub
 
     ' Panel: Alpha (rank 1) with assistant Beta, stored LEFT; Gamma (rank 2, another department) stored RIGHT;
