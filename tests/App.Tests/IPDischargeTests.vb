@@ -137,7 +137,7 @@ Public Class IPDischargeTests
         Site.Exec("INSERT INTO doctor (do_code, doc_name, doc_qual, dt_code, dp_code, sp_code, mh_code) VALUES (@p0, 'Delta Main', 'MS', @p1, @p2, @p3, @p4)",
                   p & "X", "T" & p & "DR", "D" & p & "DR", "S" & p & "DR", p & "H")
         Template(p, "TREATMENT", "Treatment Given")
-        Dim ds = Summary(p, New Dictionary(Of String, Object) From {{"treatment", "Rest"}})
+        Dim ds = Summary(p, New Dictionary(Of String, Object) From {{"treatment", "Rest"}, {"entrymode", "N"}})   ' new-style: the panel list
         Panel(ds, p & "DR", p & "DR", 1, "LEFT")
         Panel(ds, p & "DR", p & "B", 1, "LEFT")
         Panel(ds, p & "G", p & "G", 2, "RIGHT")
@@ -157,6 +157,7 @@ Public Class IPDischargeTests
                 Assert.True(left.Contains("Dr. " & d) = kv.Value(0).Contains(d(0)), d & " left, flags " & kv.Key)
                 Assert.True(right.Contains("Dr. " & d) = kv.Value(1).Contains(d(0)), d & " right, flags " & kv.Key)
             Next
+            Assert.Contains("Dr. Delta Main MS", left & right)
         Next
 
         ' PanelType=Y lays the panel out from the template's [DivDocPanel] table.
