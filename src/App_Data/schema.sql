@@ -361,5 +361,102 @@ CREATE TABLE discharge_file (
 -- ==== end of Data layer II b ====
 
 -- ==== Data layer III: clinical data ====
-
+-- Consultations (encounters) of a patient with a doctor; ip_no is set on an in-patient consultation.
+-- The other diagnosis / advice / investigation are free texts written at the consultation.
+CREATE TABLE consultation (
+    opn_key               bigserial PRIMARY KEY,
+    pt_no                 varchar(30) NOT NULL,
+    do_code               varchar(20) NOT NULL,
+    ip_no                 varchar(30),
+    vsd_date              timestamp   NOT NULL,            -- visit date
+    ipc_othrdiagnosis     text,
+    ipc_othradvice        text,
+    ipc_othrinvestigation text
+);
+CREATE INDEX consultation_pt ON consultation (pt_no, do_code);
+-- Diagnoses written at a consultation; icd_type 1 marks a provisional ("?") diagnosis,
+-- icd_level orders them (1 primary, 2 secondary, ...).
+CREATE TABLE consultation_diagnosis (
+    cd_slno   serial PRIMARY KEY,
+    opn_key   bigint       NOT NULL REFERENCES consultation,
+    icd_level integer      NOT NULL DEFAULT 1,
+    icd_type  integer      NOT NULL DEFAULT 0,
+    icd_code  varchar(20)  NOT NULL,
+    icd_desc  varchar(300) NOT NULL
+);
+-- Medicines prescribed at a consultation.
+CREATE TABLE prescription (
+    pr_slno      serial PRIMARY KEY,
+    opn_key      bigint       NOT NULL REFERENCES consultation,
+    medicinename varchar(200) NOT NULL,
+    genericname  varchar(200) NOT NULL,
+    dosage       varchar(100),
+    total_qty    numeric,
+    remarks      varchar(300)
+);
+-- The pre-discharge clinical summary a doctor writes for an admission (cv_slno: the consultation
+-- visit or transfer serial it was written at; opn_key: its consultation). The section columns are
+-- the ones pre_discharge_template names.
+CREATE TABLE clinical_summary (
+    cs_slno          serial PRIMARY KEY,
+    ip_no            varchar(30) NOT NULL,
+    pt_no            varchar(30) NOT NULL,
+    do_code          varchar(20) NOT NULL,
+    cv_slno          bigint,
+    opn_key          bigint,
+    chiefcomplaints  text,
+    presentillness   text,
+    pasthistory      text,
+    examination      text,
+    investigations   text,
+    hospitalcourse   text,
+    conditionondisch text
+);
+-- The sections of the pre-discharge summary in print order: the clinical_summary column printed
+-- and its heading.
+CREATE TABLE pre_discharge_template (
+    slno                   serial PRIMARY KEY,
+    dtc_predisdbcoulmnname varchar(60)  NOT NULL UNIQUE,
+    dtc_displaydesc        varchar(200) NOT NULL
+);
+-- Operation notes of an admission; one row per speciality that took part (ot_note_speciality).
+CREATE TABLE ot_note (
+    otnote_code   serial PRIMARY KEY,
+    ip_no         varchar(30)  NOT NULL,
+    pt_no         varchar(30)  NOT NULL,
+    ot_date       timestamp,
+    oprprocedure  varchar(300) NOT NULL,
+    oper_findings text,
+    desc_proc     text,
+    postoper      text
+);
+CREATE TABLE ot_note_speciality (
+    otnote_code integer     NOT NULL REFERENCES ot_note,
+    sp_code     varchar(20) NOT NULL REFERENCES speciality,
+    PRIMARY KEY (otnote_code, sp_code)
+);
+-- Lab results of an admission, one row per test parameter; test_name groups a report.
+CREATE TABLE lab_result (
+    lr_slno         serial PRIMARY KEY,
+    ip_no           varchar(30)  NOT NULL,
+    pt_no           varchar(30)  NOT NULL,
+    sample_no       varchar(30),
+    lrd_date        timestamp    NOT NULL,                 -- reported
+    test_name       varchar(200) NOT NULL,
+    parameter_name  varchar(200) NOT NULL,
+    result          varchar(200),
+    units           varchar(50),
+    normal_range    varchar(100),
+    interpretation  text,
+    informed_remark text                                   -- whom the result was informed to, and when
+);
+-- Radiology reports of an admission.
+CREATE TABLE radiology_report (
+    rr_slno   serial PRIMARY KEY,
+    ip_no     varchar(30)  NOT NULL,
+    pt_no     varchar(30)  NOT NULL,
+    rrd_date  timestamp    NOT NULL,
+    exam_name varchar(200) NOT NULL,
+    report    text
+);
 -- ==== end of Data layer III ====
