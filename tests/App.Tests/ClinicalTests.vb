@@ -102,12 +102,13 @@ Public Class ClinicalTests
         Assert.Contains("Cough at first visit", PreDischarge(p, "&TrSlno=11"))
     End Sub
 
-    ' Lab results (two reports of one test) and a radiology report of the summary's admission, plus another
-    ' admission's that must not show. Returns the summary's ds_slno.
+    ' Lab results (two reports of one test), a radiology report and an operation note (two specialities) of the
+    ' summary's admission, plus another admission's that must not show. Returns the summary's ds_slno.
     Private Shared Function SummaryWithResults(ByVal p As String) As Long
         Seed.All(p)
         Seed.Admission(p & "IP2", p & "PT", p & "DR", p & "H", New Date(2023, 1, 1))
-        IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis")
+        Seed.Doctor(p & "X", p & "H", speciality:="Anaesthesia")
+        IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis", "SURGICAL DETAILS", "Operations")
         Dim ds = IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", "Unstable angina"}})
         Site.Exec("INSERT INTO lab_result (ip_no, pt_no, sample_no, lrd_date, test_name, parameter_name, result, units, normal_range, interpretation, informed_remark) VALUES" &
                   " (@p0, @p1, 'S1', '2024-03-02 09:00', 'Lipid Profile', 'LDL', '160', 'mg/dL', '<100', 'High risk', 'Informed to Dr Nair')," &
@@ -116,6 +117,9 @@ Public Class ClinicalTests
                   " (@p2, @p1, 'S0', '2023-01-02 09:00', 'Thyroid Profile', 'TSH', '9.1', 'mIU/L', '0.4-4', NULL, NULL)", p & "IP", p & "PT", p & "IP2")
         Site.Exec("INSERT INTO radiology_report (ip_no, pt_no, rrd_date, exam_name, report) VALUES (@p0, @p1, '2024-03-02 11:00', 'X-Ray Chest PA', 'No active lesion')," &
                   " (@p2, @p1, '2023-01-02 11:00', 'USG Abdomen', 'Fatty liver')", p & "IP", p & "PT", p & "IP2")
+        Dim ot = Site.Scalar("INSERT INTO ot_note (ip_no, pt_no, ot_date, oprprocedure, desc_proc) VALUES (@p0, @p1, '2024-03-03 08:00', 'Coronary angiogram', 'Radial access') RETURNING otnote_code", p & "IP", p & "PT")
+        Site.Exec("INSERT INTO ot_note_speciality VALUES (@p0, @p1), (@p0, @p2)", ot, "S" & p & "DR", "S" & p & "X")
+        Site.Exec("INSERT INTO ot_note (ip_no, pt_no, ot_date, oprprocedure) VALUES (@p0, @p1, '2023-01-03', 'Appendectomy')", p & "IP2", p & "PT")
         Return ds
     End Function
 
@@ -130,6 +134,12 @@ Public Class ClinicalTests
 
         Dim html = s.Page(q)
 
+        Dim surgery = Part(html, "Operations</th>", "</table>")   ' one note, its specialities joined
+        For Each t In {"03/03/2024", "<td class='TableData'>Anaesthesia, Medicine</td>", "Coronary angiogram", "Radial access"}
+            Assert.Contains(t, surgery)
+        Next
+        Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(surgery, "Coronary angiogram").Count)
+        Assert.DoesNotContain("Appendectomy", html)
         Dim lab = Part(html, "id=""divLabResults""", "</table>")
         For Each t In {"Lab Results", "Lipid Profile &nbsp; Sample No : S1 &nbsp; Reported : 02/03/2024 09:00 AM", "<td class='TableData'>LDL</td><td class='TableData'>160</td><td class='TableData'>mg/dL</td><td class='TableData'>&lt;100</td>",
                        "HDL", "Sample No : S2 &nbsp; Reported : 04/03/2024 07:30 AM", "118"}
