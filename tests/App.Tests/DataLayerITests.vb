@@ -113,4 +113,26 @@ Public Class DataLayerITests
         Assert.DoesNotContain("DISCHARGE SUMMARY</th>", New Site().Page("Page=DSAPI&HoCode=" & p & "X&Session=" & token & "&" & q))
     End Sub
 
+    ' A template summary: ward/bed, admitting doctor, surgery date and qualification of the admission;
+    ' the digital summary dialog gets the patient's e-mail and mobile.
+    <Fact>
+    Public Sub TemplateAndDigitalSummaryCarryTheAdmissionsDetails()
+        Const p = "L1T"
+        Dim inPatientId = Seed.All(p)
+        Site.Exec("INSERT INTO inpatient_surgery (INPATIENT_ID, SUD_DATE) VALUES (@p0, '2024-03-02 09:15'), (@p0, '2024-03-03 14:40')", inPatientId)
+        Site.Exec("INSERT INTO dept_html_format VALUES (@p0, @p1, @p2)", "D" & p & "DR", "S" & p & "DR", p & ".html")
+        Dim path = IO.Path.Combine(IPDischargeTests.SiteHtmlFolder(), p & ".html")
+        IO.File.WriteAllText(path, "<div id='l1t'>[WardBed]|[Consultant]|[SurgDate]|[ConsultantQual]|[PatGenAge]|[DisDate]</div>")
+        Dim html As String
+        Try
+            html = Site.SignedIn(p & "H").Page(Summary(p, p & "H"))
+        Finally
+            IO.File.Delete(path)
+        End Try
+
+        Assert.Contains("<div id='l1t'>Ward A/B-12|Dr. Dr " & p & "DR|03/03/2024 02:40:00 PM|MBBS, MD|Male / 43 Years|06/03/2024 10:30:00 AM</div>", html)
+        Assert.Contains("id=""hdnEmail"" type=""hidden"" value=""pt@mail.test""", html)
+        Assert.Contains("id=""hdnMobile"" type=""hidden"" value=""9800000001""", html)
+    End Sub
+
 End Class
