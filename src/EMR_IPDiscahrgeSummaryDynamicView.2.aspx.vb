@@ -211,9 +211,9 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 strBuilder.AppendLine("<table class='TableData  TableDataHover' style='width:100%;'>")
                 strBuilder.AppendLine("<tr>")
                 strBuilder.AppendLine("<td>")
-                ' When Diagnosis has rows it is printed as loaded. dt is printed only when
-                ' Diagnosis itself is empty.
-                If Diagnosis.Rows.Count > 0 Then
+                ' Diagnosis is printed as loaded, unless the fallback kept the latest encounter's
+                ' rows in dt.
+                If dt.Rows.Count = 0 Then
                     For Each dr As DataRow In Diagnosis.Rows
                         strBuilder.AppendLine("<article>")
                         If dr("ICD_TYPE") = 1 Then

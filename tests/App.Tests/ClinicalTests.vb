@@ -67,7 +67,7 @@ Public Class ClinicalTests
     End Sub
 
     ' Without diagnoses or medicines at the admission's newest consultation, the page falls back to the doctor's
-    ' other consultations (newest first) and to the admission's previous prescription; another doctor's stay out.
+    ' newest consultation that has diagnoses and to the admission's previous prescription; another doctor's stay out.
     ' A CvSlno (or TrSlno) picks the clinical summary written at that visit, else the newest one shows.
     <Fact>
     Public Sub PreDischargeFallsBackToEarlierConsultationsAndPicksTheVisitsClinicalSummary()
@@ -90,8 +90,7 @@ Public Class ClinicalTests
 
         Dim diag = Part(html, "Final Diagnosis", "</Table>")
         Assert.Contains("J18.9 - Pneumonia", diag)
-        Assert.Contains("J45.9 - Asthma", diag)
-        Assert.True(diag.IndexOf("J18.9") < diag.IndexOf("J45.9"), "newest consultation first")
+        Assert.DoesNotContain("Asthma", diag)
         Assert.DoesNotContain("Gastritis", html)
         Assert.Contains("Augmentin (Amoxicillin Clavulanate)", html)
         Assert.Contains("Steam inhalation", html)
