@@ -27,13 +27,6 @@ Public Class ClinicalTests
         Return Site.SignedIn(p & "H").Page("CallFrom=PreDischargeSummary&IPNo=" & p & "IP&pt_no=" & p & "PT&DoCode=" & p & "DR" & extra)
     End Function
 
-    ' The text of html from the first marker up to the first ending after it.
-    Private Shared Function Part(ByVal html As String, ByVal marker As String, ByVal ending As String) As String
-        Dim i = html.IndexOf(marker)
-        Assert.True(i >= 0, "missing " & marker)
-        Return html.Substring(i, html.IndexOf(ending, i) - i)
-    End Function
-
     <Fact>
     Public Sub PreDischargeSummaryShowsHeaderAllergiesPatientDiagnosisSectionsSurgeriesAndAdvices()
         Const p = "C5P"
@@ -50,7 +43,7 @@ Public Class ClinicalTests
 
         Dim html = PreDischarge(p)
 
-        Dim body = Part(html, "<div id='DivDischargeSub'", "</div>")
+        Dim body = Site.Part(html, "<div id='DivDischargeSub'", "</div>")
         For Each s In {"Hospital " & p & "H", "Main Road, Kochi<br/>Phone : 0484 111222, Email : info@hosp.test", "PRE - DISCHARGE SUMMARY", "DEPARTMENT OF General Medicine",
                        "Allergies", "Sulpha Drugs", "PATIENT " & p & "PT", "01/03/2024",
                        "Final Diagnosis", "I21.0 - Acute myocardial infarction", "E11.9 - Diabetes mellitus", "Other Diagnosis", "Mild anaemia",
@@ -88,7 +81,7 @@ Public Class ClinicalTests
 
         Dim html = PreDischarge(p)
 
-        Dim diag = Part(html, "Final Diagnosis", "</Table>")
+        Dim diag = Site.Part(html, "Final Diagnosis", "</Table>")
         Assert.Contains("J18.9 - Pneumonia", diag)
         Assert.DoesNotContain("Asthma", diag)
         Assert.DoesNotContain("Gastritis", html)
@@ -133,13 +126,13 @@ Public Class ClinicalTests
 
         Dim html = s.Page(q)
 
-        Dim surgery = Part(html, "Operations</th>", "</table>")   ' one note, its specialities joined
+        Dim surgery = Site.Part(html, "Operations</th>", "</table>")   ' one note, its specialities joined
         For Each t In {"03/03/2024", "<td class='TableData'>Anaesthesia, Medicine</td>", "Coronary angiogram", "Radial access"}
             Assert.Contains(t, surgery)
         Next
         Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(surgery, "Coronary angiogram").Count)
         Assert.DoesNotContain("Appendectomy", html)
-        Dim lab = Part(html, "id=""divLabResults""", "</table>")
+        Dim lab = Site.Part(html, "id=""divLabResults""", "</table>")
         For Each t In {"Lab Results", "Lipid Profile &nbsp; Sample No : S1 &nbsp; Reported : 02/03/2024 09:00 AM", "<td class='TableData'>LDL</td><td class='TableData'>160</td><td class='TableData'>mg/dL</td><td class='TableData'>&lt;100</td>",
                        "HDL", "Sample No : S2 &nbsp; Reported : 04/03/2024 07:30 AM", "118"}
             Assert.Contains(t, lab)
@@ -148,12 +141,12 @@ Public Class ClinicalTests
         Assert.DoesNotContain("High risk", lab)
         Assert.DoesNotContain("Informed to", lab)
         Assert.DoesNotContain("Thyroid", html)
-        Dim rad = Part(html, "id=""divRadiologyResults""", "No active lesion")
+        Dim rad = Site.Part(html, "id=""divRadiologyResults""", "No active lesion")
         Assert.Contains("Radiology Results", rad)
         Assert.Contains("<b>X-Ray Chest PA</b> &nbsp; 02/03/2024 11:00 AM", rad)
         Assert.DoesNotContain("Fatty liver", html)
 
-        lab = Part(s.Page(q & "&HIDEOTHERINHEAD=Y&HideRepeatHead=Y&ShowInterpret=Y&InformedRemark=Y"), "id=""divLabResults""", "</table>")
+        lab = Site.Part(s.Page(q & "&HIDEOTHERINHEAD=Y&HideRepeatHead=Y&ShowInterpret=Y&InformedRemark=Y"), "id=""divLabResults""", "</table>")
         Assert.DoesNotContain("Sample No", lab)
         Assert.Contains(">Lipid Profile</th>", lab)
         Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(lab, "<td class='TableHead'>Test</td>").Count)
@@ -170,13 +163,13 @@ Public Class ClinicalTests
 
         Dim html = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&DsSlno=" & ds & "&SidePanel=Y&HIDEOTHERINHEAD=Y")
 
-        Dim summary = Part(html, "<div id='DivDischargeSub'", "id='DivDSDoctor'")
+        Dim summary = Site.Part(html, "<div id='DivDischargeSub'", "id='DivDSDoctor'")
         Assert.Contains("Final Diagnosis", summary)
         Assert.Contains("Unstable angina", summary)
-        Dim lab = Part(summary, "<div id='divDsLabResults' >", "</table>")
+        Dim lab = Site.Part(summary, "<div id='divDsLabResults' >", "</table>")
         Assert.Contains(">Lipid Profile</th>", lab)
         Assert.Contains("<td class='TableData'>HDL</td><td class='TableData'>35</td>", lab)
-        Assert.Contains("<b>X-Ray Chest PA</b>", Part(summary, "<div id='divDsRadiologyResults' >", "No active lesion"))
+        Assert.Contains("<b>X-Ray Chest PA</b>", Site.Part(summary, "<div id='divDsRadiologyResults' >", "No active lesion"))
         Assert.DoesNotContain("Thyroid", html)
         Assert.DoesNotContain("<div id=""divLabResults"" style=""margin-top: 50px;""><div", html)
     End Sub

@@ -27,13 +27,6 @@ Public Class IPDischargeTests
         Site.Exec("INSERT INTO discharge_doctor (ds_slno, do_code, asst_do_code, docrank, leftright) VALUES (@p0, @p1, @p2, @p3, @p4)", dsSlNo, mainDoc, doc, rank, side)
     End Sub
 
-    ' The text of html from the first marker up to the first ending after it.
-    Private Shared Function Part(ByVal html As String, ByVal marker As String, ByVal ending As String) As String
-        Dim i = html.IndexOf(marker)
-        Assert.True(i >= 0, "missing " & marker)
-        Return html.Substring(i, html.IndexOf(ending, i) - i)
-    End Function
-
     <Fact>
     Public Sub FullSummaryShowsSectionsMedicinesPanelAndApprovers()
         Const p = "D2F"
@@ -74,7 +67,7 @@ Public Class IPDischargeTests
                        "Discharge Advice", "Paracetamol (Crocin)", "500mg", "TID", "5 Days", "Insulin (Mixtard)", "12U<br/>8U<br/>", "Morning 10Days<br/>Night 10Days"}
             Assert.Contains(s, html)
         Next
-        Dim panelHtml = Part(html, "id='TblDoctor'", "</table>")
+        Dim panelHtml = Site.Part(html, "id='TblDoctor'", "</table>")
         Assert.Contains("Dr " & p & "DR MBBS, MD", panelHtml)
         Assert.Contains("Dr. Asha Assistant MBBS DNB", panelHtml)
         Assert.Contains("Junior Resident", panelHtml)
@@ -100,7 +93,7 @@ Public Class IPDischargeTests
         Assert.Contains("DEATH SUMMARY", html)
         Assert.DoesNotContain("DISCHARGE SUMMARY</th>", html)
         Assert.Contains("04/03/2024", html)
-        Dim death = Part(html, "id='TblDeathDet'", "</table>")
+        Dim death = Site.Part(html, "id='TblDeathDet'", "</table>")
         For Each s In {"Cause Of Death", "Cardiac arrest", "Antecedent Cause", "Septicaemia", "Underlying Cause", "Diabetes", "Declared By", "Devi Declarer"}
             Assert.Contains(s, death)
         Next
@@ -151,8 +144,8 @@ Public Class IPDischargeTests
             {"&DeptOnly=Y", {"ABD", ""}}}      ' only the summary doctor's department, all left
         For Each kv In layouts
             Dim html = web.Page(url & kv.Key)
-            Dim left = Part(html, "id='TblDoctor'", "id='TblDoctorRight'")
-            Dim right = Part(html, "id='TblDoctorRight'", "</table>")
+            Dim left = Site.Part(html, "id='TblDoctor'", "id='TblDoctorRight'")
+            Dim right = Site.Part(html, "id='TblDoctorRight'", "</table>")
             For Each d In {"Alpha Main", "Beta Asst", "Gamma Main", "Delta Main"}
                 Assert.True(left.Contains("Dr. " & d) = kv.Value(0).Contains(d(0)), d & " left, flags " & kv.Key)
                 Assert.True(right.Contains("Dr. " & d) = kv.Value(1).Contains(d(0)), d & " right, flags " & kv.Key)
@@ -172,8 +165,8 @@ Public Class IPDischargeTests
             System.IO.File.Delete(path)
         End Try
         Assert.Contains("OUR DOCTORS", panelHtml)
-        Dim leftPanel = Part(panelHtml, "id='divDsDrPanel'", "</div>")
-        Dim rightPanel = Part(panelHtml, "id='TblDoctorRight'", "</div>")
+        Dim leftPanel = Site.Part(panelHtml, "id='divDsDrPanel'", "</div>")
+        Dim rightPanel = Site.Part(panelHtml, "id='TblDoctorRight'", "</div>")
         Assert.Contains("Dr. Alpha Main", leftPanel)
         Assert.Contains("Dr. Beta Asst", leftPanel)
         Assert.Contains("Dr. Delta Main", leftPanel)

@@ -1,5 +1,4 @@
 Imports System.Net.Http
-Imports System.Text.RegularExpressions
 
 ' The page's static markup and script (the string resource) and the server ends its links call:
 ' the page method SavePrintcount (Print), the Export postback (Word download).
@@ -50,16 +49,8 @@ Public Class PageScriptTests
         Summary("PSC")
         Dim s = Site.SignedIn("PSCH")
         Dim query = "Pt_No=PSCPT&IpNo=PSCIP&DoCode=PSCDR&Export=Y"
-        Dim html = s.Page(query)
         ' The postback the Export link makes ($('#btnExport').click() → __doPostBack('btnExport','')).
-        Dim form As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
-            form(m.Groups(1).Value) = Net.WebUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        form("__EVENTTARGET") = "btnExport"
-        form("__EVENTARGUMENT") = ""
-
-        Dim r = s.Post(Site.PagePath & "?" & query, form)
+        Dim r = s.PostBack(query, "btnExport")
 
         Assert.Equal("application/vnd.ms-word", r.Content.Headers.ContentType.MediaType)
         Assert.Contains("filename=DischargeSummary_PSCPT.doc", r.Content.Headers.GetValues("Content-Disposition").First())

@@ -1,5 +1,4 @@
 Imports System.Net.Http
-Imports System.Text.RegularExpressions
 
 ' The downloads PDFGenerator sends, through the page: the PDF print (job 5), the Word export with
 ' DocDownload=Y (job 7), and the callers' error path when the renderer fails.
@@ -35,18 +34,6 @@ Public Class PdfTests
         End Try
     End Function
 
-    ' GETs the page, then posts it back as script clicking the hidden button target does (__doPostBack).
-    Private Shared Function PostBack(ByVal s As Site, ByVal query As String, ByVal target As String) As HttpResponseMessage
-        Dim html = s.Page(query)
-        Dim form As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(html, "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
-            form(m.Groups(1).Value) = Net.WebUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        form("__EVENTTARGET") = target
-        form("__EVENTARGUMENT") = ""
-        Return s.Post(Site.PagePath & "?" & query, form)
-    End Function
-
     Private Shared Function FileName(ByVal r As HttpResponseMessage) As String
         Return r.Content.Headers.GetValues("Content-Disposition").First()
     End Function
@@ -77,7 +64,7 @@ Public Class PdfTests
         IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis")
         IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", "Dengue fever"}})
 
-        Dim r = PostBack(Site.SignedIn(p & "H"), "Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR", "btprint")
+        Dim r = Site.SignedIn(p & "H").PostBack("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR", "btprint")
 
         Assert.Equal("application/pdf", r.Content.Headers.ContentType.MediaType)
         Assert.Equal("inline; filename=DischargeSummary.pdf", FileName(r))
@@ -94,7 +81,7 @@ Public Class PdfTests
         IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis")
         IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", "Typhoid fever"}})
 
-        Dim r = PostBack(Site.SignedIn(p & "H"), "Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&Export=Y&DocDownload=Y", "btnExport")
+        Dim r = Site.SignedIn(p & "H").PostBack("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&Export=Y&DocDownload=Y", "btnExport")
 
         Assert.Equal("application/vnd.ms-word", r.Content.Headers.ContentType.MediaType)
         Assert.Equal("attachment; filename=DischargeSummary_PDCPT.doc", FileName(r))

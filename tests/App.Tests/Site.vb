@@ -1,5 +1,6 @@
 Imports System.Net
 Imports System.Net.Http
+Imports System.Text.RegularExpressions
 Imports Npgsql
 
 ' The started site and its database, as the tests reach them.
@@ -35,6 +36,24 @@ Public Class Site
     Public Function Page(ByVal query As String) As String
         Dim r = [Get](PagePath & "?" & query)
         Return r.Content.ReadAsStringAsync().Result
+    End Function
+
+    ' GETs the page, then posts it back as script clicking the hidden button target does (__doPostBack).
+    Public Function PostBack(ByVal query As String, ByVal target As String) As HttpResponseMessage
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(Page(query), "<input type=""hidden"" name=""(__\w+)"" id=""\w+"" value=""([^""]*)""")
+            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        form("__EVENTTARGET") = target
+        form("__EVENTARGUMENT") = ""
+        Return Post(PagePath & "?" & query, form)
+    End Function
+
+    ' The text of html from the first marker up to the first ending after it.
+    Public Shared Function Part(ByVal html As String, ByVal marker As String, ByVal ending As String) As String
+        Dim i = html.IndexOf(marker)
+        Assert.True(i >= 0, "missing " & marker)
+        Return html.Substring(i, html.IndexOf(ending, i) - i)
     End Function
 
     ' Runs SQL with @p0, @p1, ... parameters against the site's database.
