@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# Builds and starts the discharge summary site: PostgreSQL 15 (a cluster of its own under .run/pg),
+# Builds and starts the discharge summary site: PostgreSQL 15 (a cluster of its own under /tmp/emr-pg-*),
 # fastcgi-mono-server4 and nginx, all on 127.0.0.1.
 #   ./start.sh          build and start; the page is then at http://127.0.0.1:$EMR_PORT/EMR/IPDiscahrgeSummaryDynamicView.aspx
 #   ./start.sh stop     stop what it started
@@ -9,6 +9,8 @@ cd "$(dirname "$(readlink -f "$0")")"
 ROOT=$PWD
 SITE=$ROOT/src
 RUN=$ROOT/.run
+# the database cluster of this checkout, where the postgres user can reach it wherever the checkout lies
+PGDIR=/tmp/emr-pg-$(printf %s "$ROOT" | cksum | cut -d' ' -f1)
 EMR_PORT=${EMR_PORT:-8080}
 PG_PORT=5433          # the connection string in src/web.config names this port
 FCGI_PORT=9001
@@ -29,14 +31,14 @@ build() {
 }
 
 start_db() {
-    mkdir -p "$RUN/pg"
-    chown postgres:postgres "$RUN/pg"
+    mkdir -p "$PGDIR"
+    chown postgres:postgres "$PGDIR"
     local fresh=
-    if [ ! -f "$RUN/pg/data/PG_VERSION" ]; then
-        as_postgres "$PGBIN/initdb -D $RUN/pg/data -U postgres -A trust -E UTF8 --locale=C.UTF-8 >$RUN/pg/initdb.log 2>&1"
+    if [ ! -f "$PGDIR/data/PG_VERSION" ]; then
+        as_postgres "$PGBIN/initdb -D $PGDIR/data -U postgres -A trust -E UTF8 --locale=C.UTF-8 >$PGDIR/initdb.log 2>&1"
         fresh=1
     fi
-    as_postgres "$PGBIN/pg_ctl -D $RUN/pg/data -l $RUN/pg/server.log -w -t 30 -o '-c listen_addresses=127.0.0.1 -p $PG_PORT -k $RUN/pg' start" >/dev/null
+    as_postgres "$PGBIN/pg_ctl -D $PGDIR/data -l $PGDIR/server.log -w -t 30 -o '-c listen_addresses=127.0.0.1 -p $PG_PORT -k $PGDIR' start" >/dev/null
     if [ -n "$fresh" ]; then
         psql -q -h 127.0.0.1 -p $PG_PORT -U postgres -c 'create database emr'
         psql -q -v ON_ERROR_STOP=1 -h 127.0.0.1 -p $PG_PORT -U postgres -d emr -f "$SITE/App_Data/schema.sql"
@@ -46,6 +48,7 @@ start_db() {
 start_web() {
     mkdir -p "$RUN/nginx/tmp"
     cat > "$RUN/nginx/nginx.conf" <<EOF
+user root;
 worker_processes 1;
 pid $RUN/nginx/nginx.pid;
 error_log $RUN/nginx/error.log;
@@ -85,8 +88,8 @@ stop() {
     [ -f "$RUN/nginx/nginx.pid" ] && kill "$(cat "$RUN/nginx/nginx.pid")" 2>/dev/null || true
     [ -f "$RUN/fastcgi.pid" ] && kill -- -"$(cat "$RUN/fastcgi.pid")" 2>/dev/null || true
     rm -f "$RUN/fastcgi.pid"
-    if [ -f "$RUN/pg/data/postmaster.pid" ]; then
-        as_postgres "$PGBIN/pg_ctl -D $RUN/pg/data -m fast -w stop" >/dev/null || true
+    if [ -f "$PGDIR/data/postmaster.pid" ]; then
+        as_postgres "$PGBIN/pg_ctl -D $PGDIR/data -m fast -w stop" >/dev/null || true
     fi
 }
 
