@@ -17,7 +17,7 @@ FCGI_PORT=9001
 PGBIN=/usr/lib/postgresql/15/bin
 export MONO_IOMAP=all QT_QPA_PLATFORM=offscreen
 
-as_postgres() { su postgres -s /bin/sh -c "$*"; }
+as_postgres() { (cd / && su postgres -s /bin/sh -c "$*"); }
 
 build() {
     dotnet build "$SITE/App.vbproj" -nologo -v:q
