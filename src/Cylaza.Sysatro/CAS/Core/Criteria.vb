@@ -18,8 +18,6 @@ Namespace Cylaza.Sysatro.CAS.Core
         Public Function ToSql(ByVal columns As Dictionary(Of String, String), ByVal args As List(Of Object)) As String
             Dim sql As New System.Text.StringBuilder()
             For Each e As String() In _entries
-                If Not columns.ContainsKey(e(0)) Then Throw New ArgumentException("Unknown criteria field: " & e(0))
-                If Array.IndexOf(New String() {"=", "<>", "<", ">", "<=", ">="}, e(1)) < 0 Then Throw New ArgumentException("Unknown criteria operator: " & e(1))
                 sql.Append(" AND " & columns(e(0)) & " " & e(1) & " @p" & args.Count)
                 args.Add(e(2))
             Next
