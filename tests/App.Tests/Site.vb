@@ -58,25 +58,21 @@ Public Class Site
 
     ' Runs SQL with @p0, @p1, ... parameters against the site's database.
     Public Shared Function Exec(ByVal sql As String, ParamArray args() As Object) As Integer
-        Using con As New NpgsqlConnection(ConnectionString)
-            con.Open()
-            Using cmd As New NpgsqlCommand(sql, con)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("p" & i, If(args(i), DBNull.Value))
-                Next
-                Return cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        Return CInt(Run(sql, args, Function(cmd) cmd.ExecuteNonQuery()))
     End Function
 
     Public Shared Function Scalar(ByVal sql As String, ParamArray args() As Object) As Object
+        Return Run(sql, args, Function(cmd) cmd.ExecuteScalar())
+    End Function
+
+    Private Shared Function Run(ByVal sql As String, ByVal args() As Object, ByVal execute As Func(Of NpgsqlCommand, Object)) As Object
         Using con As New NpgsqlConnection(ConnectionString)
             con.Open()
             Using cmd As New NpgsqlCommand(sql, con)
                 For i = 0 To args.Length - 1
                     cmd.Parameters.AddWithValue("p" & i, If(args(i), DBNull.Value))
                 Next
-                Return cmd.ExecuteScalar()
+                Return execute(cmd)
             End Using
         End Using
     End Function
