@@ -6,16 +6,10 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ' consultations with the doctor (newest consultation first). x, a and b (the callers pass Nothing,
         ' "" and "") have no effect.
         Public Function LoadDiagnosis(ByVal ptNo As String, ByVal opnKey As Object, ByVal x As Object, ByVal doCode As String, ByVal a As String, ByVal b As String) As DataTable
-            Try
-                Return Core.DataAccess.GetDataTable("SELECT c.opn_key, d.icd_level, c.vsd_date, d.icd_type, d.icd_code, d.icd_desc" &
-                                                    " FROM consultation c JOIN consultation_diagnosis d ON d.opn_key = c.opn_key" &
-                                                    " WHERE c.pt_no = @p0 AND c.do_code = @p1 AND (@p2::bigint IS NULL OR c.opn_key = @p2::bigint)" &
-                                                    " ORDER BY c.opn_key DESC, d.icd_level, d.cd_slno", ptNo, doCode, opnKey)
-            Catch ex As Exception
-                Dim objGen As New GenFunction
-                objGen.AddToLogFile("IpDiagnosisBLL.LoadDiagnosis, Exception: " & ex.Message, ex, "", "")
-                Throw
-            End Try
+            Return Core.DataAccess.GetDataTable("SELECT c.opn_key, d.icd_level, c.vsd_date, d.icd_type, d.icd_code, d.icd_desc" &
+                                                " FROM consultation c JOIN consultation_diagnosis d ON d.opn_key = c.opn_key" &
+                                                " WHERE c.pt_no = @p0 AND c.do_code = @p1 AND (@p2::bigint IS NULL OR c.opn_key = @p2::bigint)" &
+                                                " ORDER BY c.opn_key DESC, d.icd_level, d.cd_slno", ptNo, doCode, opnKey)
         End Function
 
     End Class

@@ -11,73 +11,58 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ' the doctor and the admission dates included (the summary already names the admission), have no effect.
         Public Function LoadLabResult(ByVal doCode As String, ByVal ptNo As String, ByVal dsSlno As String, ByVal a4 As String, ByVal admitDate As String, ByVal ipDate As String, ByVal a7 As String, ByVal a8 As String, ByVal a9 As String, ByVal a10 As String, ByVal callFrom As String, ByVal moduleCode As String, ByVal a13 As String, ByVal hideOtherInHead As String, ByVal a15 As String, ByVal a16 As String, ByVal a17 As String, ByVal a18 As String, ByVal viewType As String, ByVal a20 As String, ByVal a21 As Boolean, ByVal a22 As Boolean, ByVal a23 As String, ByVal informedRemark As String, ByVal showInterpret As String, ByVal hideRepeatHead As String) As System.Text.StringBuilder
             Dim sb As New System.Text.StringBuilder
-            Try
-                Dim dt As DataTable = Core.DataAccess.GetDataTable("SELECT sample_no, lrd_date, test_name, parameter_name, result, units, normal_range, interpretation, informed_remark" &
-                                                                   " FROM lab_result WHERE pt_no = @p0 AND ip_no = (SELECT ip_no FROM discharge_summary WHERE ds_slno = CAST(NULLIF(@p1, '') AS bigint))" &
-                                                                   " ORDER BY lrd_date, test_name, sample_no, lr_slno", ptNo, dsSlno)
-                If dt.Rows.Count = 0 Then Return sb
-                Dim sColumnHead As String = "<tr><td class='TableHead'>Test</td><td class='TableHead'>Result</td><td class='TableHead'>Units</td><td class='TableHead'>Normal Range</td></tr>"
-                Dim sReport As String = Nothing
-                sb.AppendLine("<div Class='DisHead'>Lab Results</div>")
-                sb.AppendLine("<table class='TableData LabResult' style='width:100%;'>")
-                If hideRepeatHead = "Y" Then sb.AppendLine(sColumnHead)
-                For Each dr As DataRow In dt.Rows
-                    Dim sThis As String = dr("test_name") & "|" & dr("sample_no") & "|" & CDate(dr("lrd_date")).Ticks
-                    If sThis <> sReport Then
-                        sReport = sThis
-                        Dim sHead As String = System.Web.HttpUtility.HtmlEncode(dr("test_name").ToString)
-                        If hideOtherInHead <> "Y" Then
-                            If Not IsDBNull(dr("sample_no")) Then sHead &= " &nbsp; Sample No : " & System.Web.HttpUtility.HtmlEncode(dr("sample_no").ToString)
-                            sHead &= " &nbsp; Reported : " & CDate(dr("lrd_date")).ToString("dd/MM/yyyy hh:mm tt", System.Globalization.CultureInfo.InvariantCulture)
-                        End If
-                        sb.AppendLine("<tr><th colspan='4' class='LabHead' style='text-align:left;'>" & sHead & "</th></tr>")
-                        If hideRepeatHead <> "Y" Then sb.AppendLine(sColumnHead)
+            Dim dt As DataTable = Core.DataAccess.GetDataTable("SELECT sample_no, lrd_date, test_name, parameter_name, result, units, normal_range, interpretation, informed_remark" &
+                                                               " FROM lab_result WHERE pt_no = @p0 AND ip_no = (SELECT ip_no FROM discharge_summary WHERE ds_slno = CAST(NULLIF(@p1, '') AS bigint))" &
+                                                               " ORDER BY lrd_date, test_name, sample_no, lr_slno", ptNo, dsSlno)
+            If dt.Rows.Count = 0 Then Return sb
+            Dim sColumnHead As String = "<tr><td class='TableHead'>Test</td><td class='TableHead'>Result</td><td class='TableHead'>Units</td><td class='TableHead'>Normal Range</td></tr>"
+            Dim sReport As String = Nothing
+            sb.AppendLine("<div Class='DisHead'>Lab Results</div>")
+            sb.AppendLine("<table class='TableData LabResult' style='width:100%;'>")
+            If hideRepeatHead = "Y" Then sb.AppendLine(sColumnHead)
+            For Each dr As DataRow In dt.Rows
+                Dim sThis As String = dr("test_name") & "|" & dr("sample_no") & "|" & CDate(dr("lrd_date")).Ticks
+                If sThis <> sReport Then
+                    sReport = sThis
+                    Dim sHead As String = System.Web.HttpUtility.HtmlEncode(dr("test_name").ToString)
+                    If hideOtherInHead <> "Y" Then
+                        If Not IsDBNull(dr("sample_no")) Then sHead &= " &nbsp; Sample No : " & System.Web.HttpUtility.HtmlEncode(dr("sample_no").ToString)
+                        sHead &= " &nbsp; Reported : " & CDate(dr("lrd_date")).ToString("dd/MM/yyyy hh:mm tt", System.Globalization.CultureInfo.InvariantCulture)
                     End If
-                    sb.AppendLine("<tr><td class='TableData'>" & Enc(dr("parameter_name")) & "</td><td class='TableData'>" & Enc(dr("result")) & "</td><td class='TableData'>" & Enc(dr("units")) & "</td><td class='TableData'>" & Enc(dr("normal_range")) & "</td></tr>")
-                    If showInterpret = "Y" AndAlso Not IsDBNull(dr("interpretation")) Then
-                        sb.AppendLine("<tr><td class='TableData' colspan='4' style='white-space: pre-wrap;'>Interpretation : " & Enc(dr("interpretation")) & "</td></tr>")
-                    End If
-                    If informedRemark = "Y" AndAlso Not IsDBNull(dr("informed_remark")) Then
-                        sb.AppendLine("<tr><td class='TableData' colspan='4'>Informed : " & Enc(dr("informed_remark")) & "</td></tr>")
-                    End If
-                Next
-                sb.AppendLine("</table>")
-                Return sb
-            Catch ex As Exception
-                Log("LoadLabResult", ex)
-                Throw
-            End Try
+                    sb.AppendLine("<tr><th colspan='4' class='LabHead' style='text-align:left;'>" & sHead & "</th></tr>")
+                    If hideRepeatHead <> "Y" Then sb.AppendLine(sColumnHead)
+                End If
+                sb.AppendLine("<tr><td class='TableData'>" & Enc(dr("parameter_name")) & "</td><td class='TableData'>" & Enc(dr("result")) & "</td><td class='TableData'>" & Enc(dr("units")) & "</td><td class='TableData'>" & Enc(dr("normal_range")) & "</td></tr>")
+                If showInterpret = "Y" AndAlso Not IsDBNull(dr("interpretation")) Then
+                    sb.AppendLine("<tr><td class='TableData' colspan='4' style='white-space: pre-wrap;'>Interpretation : " & Enc(dr("interpretation")) & "</td></tr>")
+                End If
+                If informedRemark = "Y" AndAlso Not IsDBNull(dr("informed_remark")) Then
+                    sb.AppendLine("<tr><td class='TableData' colspan='4'>Informed : " & Enc(dr("informed_remark")) & "</td></tr>")
+                End If
+            Next
+            sb.AppendLine("</table>")
+            Return sb
         End Function
 
         ' The radiology reports of patient ptNo in the admission of summary dsSlno: per report its examination,
         ' date and text. No reports: "". The other arguments have no effect (see LoadLabResult).
         Public Function LoadRadiologyResult(ByVal doCode As String, ByVal a2 As String, ByVal a3 As String, ByVal a4 As String, ByVal a5 As String, ByVal callFrom As String, ByVal a7 As String, ByVal a8 As String, ByVal a9 As String, ByVal ptNo As String, ByVal dsSlno As String, ByVal a12 As String, ByVal a13 As String, ByVal a14 As String) As System.Text.StringBuilder
             Dim sb As New System.Text.StringBuilder
-            Try
-                Dim dt As DataTable = Core.DataAccess.GetDataTable("SELECT rrd_date, exam_name, report FROM radiology_report" &
-                                                                   " WHERE pt_no = @p0 AND ip_no = (SELECT ip_no FROM discharge_summary WHERE ds_slno = CAST(NULLIF(@p1, '') AS bigint))" &
-                                                                   " ORDER BY rrd_date, rr_slno", ptNo, dsSlno)
-                If dt.Rows.Count = 0 Then Return sb
-                sb.AppendLine("<div Class='DisHead'>Radiology Results</div>")
-                For Each dr As DataRow In dt.Rows
-                    sb.AppendLine("<p><b>" & Enc(dr("exam_name")) & "</b> &nbsp; " & CDate(dr("rrd_date")).ToString("dd/MM/yyyy hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</p>")
-                    sb.AppendLine("<p style='text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & Enc(dr("report")) & "</p>")
-                Next
-                Return sb
-            Catch ex As Exception
-                Log("LoadRadiologyResult", ex)
-                Throw
-            End Try
+            Dim dt As DataTable = Core.DataAccess.GetDataTable("SELECT rrd_date, exam_name, report FROM radiology_report" &
+                                                               " WHERE pt_no = @p0 AND ip_no = (SELECT ip_no FROM discharge_summary WHERE ds_slno = CAST(NULLIF(@p1, '') AS bigint))" &
+                                                               " ORDER BY rrd_date, rr_slno", ptNo, dsSlno)
+            If dt.Rows.Count = 0 Then Return sb
+            sb.AppendLine("<div Class='DisHead'>Radiology Results</div>")
+            For Each dr As DataRow In dt.Rows
+                sb.AppendLine("<p><b>" & Enc(dr("exam_name")) & "</b> &nbsp; " & CDate(dr("rrd_date")).ToString("dd/MM/yyyy hh:mm tt", System.Globalization.CultureInfo.InvariantCulture) & "</p>")
+                sb.AppendLine("<p style='text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & Enc(dr("report")) & "</p>")
+            Next
+            Return sb
         End Function
 
         Private Shared Function Enc(ByVal value As Object) As String
             Return System.Web.HttpUtility.HtmlEncode(Convert.ToString(value))
         End Function
-
-        Private Sub Log(ByVal method As String, ByVal ex As Exception)
-            Dim objGen As New GenFunction
-            objGen.AddToLogFile("LabResultBLL." & method & ", Exception: " & ex.Message, ex, "", "")
-        End Sub
 
     End Class
 

@@ -4,12 +4,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ' Patients matching the caller's SQL condition (the WHERE of the query, as given).
         Public Function GetPatientList(ByVal condition As String) As DataTable
-            Try
-                Return Core.DataAccess.GetDataTable("SELECT PT_NO FROM patient WHERE " & condition)
-            Catch ex As Exception
-                Call New GenFunction().AddToLogFile("Method : PatientBLL.GetPatientList , Exception: " & ex.Message, ex, "", "")
-                Throw
-            End Try
+            Return Core.DataAccess.GetDataTable("SELECT PT_NO FROM patient WHERE " & condition)
         End Function
 
     End Class

@@ -4,12 +4,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ' Where the patient's scanned files are served from.
         Public Function GetScannedFilePath(ByVal ptNo As String) As DataTable
-            Try
-                Return Core.DataAccess.GetDataTable("SELECT SFC_HTTPPATH FROM scanned_file_path WHERE PT_NO = @p0", ptNo)
-            Catch ex As Exception
-                Call New GenFunction().AddToLogFile("Method : PatientFileBLL.GetScannedFilePath , Exception: " & ex.Message, ex, "", "")
-                Throw
-            End Try
+            Return Core.DataAccess.GetDataTable("SELECT SFC_HTTPPATH FROM scanned_file_path WHERE PT_NO = @p0", ptNo)
         End Function
 
     End Class

@@ -4,13 +4,8 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ' The hospital's default portal user.
         Public Function GetPortalSettings(ByVal hoCode As String) As DataTable
-            Try
-                Return Core.DataAccess.GetDataTable("SELECT u.USC_NAME, p.PSC_DEFPORTALUSCODE FROM portal_settings p" &
-                    " JOIN users u ON u.USC_CODE = p.PSC_DEFPORTALUSCODE WHERE p.MH_CODE = @p0", hoCode)
-            Catch ex As Exception
-                Call New GenFunction().AddToLogFile("Method : PortalUserBLL.GetPortalSettings , Exception: " & ex.Message, ex, "", "")
-                Throw
-            End Try
+            Return Core.DataAccess.GetDataTable("SELECT u.USC_NAME, p.PSC_DEFPORTALUSCODE FROM portal_settings p" &
+                " JOIN users u ON u.USC_CODE = p.PSC_DEFPORTALUSCODE WHERE p.MH_CODE = @p0", hoCode)
         End Function
 
     End Class
