@@ -11,10 +11,10 @@ Namespace Cylaza.Sysatro.PdfGenerator
         Public Property ErrorString As String = ""
 
         ' The two flags are the open option. downloadFile: True sends the file as an attachment (the browser
-        ' saves it), False opens it in the browser. No caller sets the second flag, so it is not read.
+        ' saves it), False opens it in the browser. No caller sets openInNewWindow, so it is not read.
         ' On success the response ends here; on a renderer failure the response is left alone and
         ' ErrorString holds the error.
-        Public Sub GenerateAndDownloadPdf(ByVal fileName As String, ByVal downloadFile As Boolean, ByVal b2 As Boolean)
+        Public Sub GenerateAndDownloadPdf(ByVal fileName As String, ByVal downloadFile As Boolean, ByVal openInNewWindow As Boolean)
             Dim Response As System.Web.HttpResponse = System.Web.HttpContext.Current.Response
             Dim disposition As String = If(downloadFile, "attachment", "inline") & "; filename=" & fileName
             ErrorString = ""

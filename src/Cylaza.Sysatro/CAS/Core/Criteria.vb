@@ -5,7 +5,7 @@ Namespace Cylaza.Sysatro.CAS.Core
 
         Private ReadOnly _entries As New List(Of String())
 
-        Public Sub Add(ByVal field As String, ByVal op As String, ByVal value As String, ByVal x As String)
+        Public Sub Add(ByVal field As String, ByVal op As String, ByVal value As String, ByVal andOr As String)
             _entries.Add(New String() {field, op, value})
         End Sub
 

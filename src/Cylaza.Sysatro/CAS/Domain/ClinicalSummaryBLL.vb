@@ -19,8 +19,8 @@ Namespace Cylaza.Sysatro.CAS.Domain
         End Function
 
         ' The admission's operation notes (whoever operated) in date order, one row per speciality that took part (SP_NAME is
-        ' null for a note without one). The last two arguments (the callers pass "" and Nothing) have no effect.
-        Public Function GetSurgeryDetails(ByVal ipNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal a As String, ByVal b As Object) As DataTable
+        ' null for a note without one). otnoteCode and otDate (the callers pass "" and Nothing) have no effect.
+        Public Function GetSurgeryDetails(ByVal ipNo As String, ByVal ptNo As String, ByVal doCode As String, ByVal otnoteCode As String, ByVal otDate As Object) As DataTable
             Return Core.DataAccess.GetDataTable("SELECT n.otnote_code, n.ot_date, n.oprprocedure, s.spc_desc AS sp_name, n.oper_findings, n.desc_proc, n.postoper" &
                                                 " FROM ot_note n LEFT JOIN ot_note_speciality ns ON ns.otnote_code = n.otnote_code" &
                                                 " LEFT JOIN speciality s ON s.sp_code = ns.sp_code" &

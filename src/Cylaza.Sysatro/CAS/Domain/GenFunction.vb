@@ -6,7 +6,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ' Appends the time, the message and the exception (when given) to the day's log file under the
         ' site's Errorlog/ folder. A failure to write is swallowed: logging never throws into its caller.
-        Public Sub AddToLogFile(ByVal message As String, ByVal ex As Exception, ByVal a As String, ByVal b As String)
+        Public Sub AddToLogFile(ByVal message As String, ByVal ex As Exception, ByVal moduleName As String, ByVal userName As String)
             Try
                 Dim sFolder As String = System.IO.Path.Combine(System.Web.Hosting.HostingEnvironment.ApplicationPhysicalPath, "Errorlog")
                 Dim sText As String = Date.Now.ToString("dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & " " & message & Environment.NewLine
