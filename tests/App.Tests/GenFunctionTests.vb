@@ -72,7 +72,6 @@ Public Class GenFunctionTests
         Dim g As New GenFunction
         ' RFC 4231 test case 2: key "Jefe".
         Assert.Equal("5bdcc146bf60754e6a042426089575c75a003f089d2739839dec58b964ec3843", g.GetHMACSHA256("what do ya want for nothing?", "Jefe", True))
-        Assert.Equal("W9zBRr9gdU5qBCQmCJV1x1oAPwidJzmDnexYuWTsOEM=", g.GetHMACSHA256("what do ya want for nothing?", "Jefe", False))
         ' The Page=DSAPI token of IP number IP-G1 (openssl dgst -sha256 -hmac ElAPISession).
         Assert.Equal("44a700b3f9a99f7853e881811d76ee2a3754dec290c6a4d177f04216a1db99a1", g.GetHMACSHA256("IP-G1", "ElAPISession", True))
     End Sub

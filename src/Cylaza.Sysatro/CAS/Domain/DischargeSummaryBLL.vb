@@ -8,9 +8,6 @@ Namespace Cylaza.Sysatro.CAS.Domain
         ' print is the original (1) and every later one is a duplicate (> 1).
         Public Function GetdischargePrintCount(ByVal dsSlNo As Long) As Integer
             Dim dt As DataTable = Core.DataAccess.GetDataTable("SELECT dsn_printcount + 1 AS printcopy FROM discharge_summary WHERE ds_slno = @p0", dsSlNo)
-            If dt.Rows.Count = 0 Then
-                Throw New ArgumentException("No discharge summary " & dsSlNo)
-            End If
             Return CInt(dt.Rows(0)("printcopy"))
         End Function
 

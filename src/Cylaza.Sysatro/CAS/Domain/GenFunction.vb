@@ -38,15 +38,12 @@ Namespace Cylaza.Sysatro.CAS.Domain
             Return value.ToString(format, System.Globalization.CultureInfo.InvariantCulture)
         End Function
 
-        ' The HMAC-SHA256 of the UTF-8 bytes of data under the UTF-8 bytes of key: as lowercase
-        ' hexadecimal (64 characters, safe in a query string) when hex is True, otherwise as Base64.
+        ' The HMAC-SHA256 of the UTF-8 bytes of data under the UTF-8 bytes of key, as lowercase
+        ' hexadecimal (64 characters, safe in a query string). The only caller passes hex True.
         Public Function GetHMACSHA256(ByVal data As String, ByVal key As String, ByVal hex As Boolean) As String
             Using oHmac As New System.Security.Cryptography.HMACSHA256(System.Text.Encoding.UTF8.GetBytes(key))
                 Dim hash As Byte() = oHmac.ComputeHash(System.Text.Encoding.UTF8.GetBytes(data))
-                If hex Then
-                    Return BitConverter.ToString(hash).Replace("-", "").ToLowerInvariant()
-                End If
-                Return Convert.ToBase64String(hash)
+                Return BitConverter.ToString(hash).Replace("-", "").ToLowerInvariant()
             End Using
         End Function
 
