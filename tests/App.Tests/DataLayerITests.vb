@@ -1,5 +1,5 @@
 ' Data layer I (issue 3) through the page: hospital header, patient table, doctor's department,
-' hospital settings, menu rights, portal user, digital-bill flag, scanned file path.
+' hospital settings, menu rights, digital-bill flag, scanned file path (the portal user: GenFunctionTests).
 ' Each test uses its own prefix for every code it inserts.
 Public Class DataLayerITests
 
@@ -91,26 +91,6 @@ Public Class DataLayerITests
         html = Site.SignedIn(p & "H", "NORIGHT").Page(after)
         Assert.DoesNotContain(Denied, html)
         Assert.Contains("DISCHARGE SUMMARY</th>", html)
-    End Sub
-
-    ' Page=DSAPI signs in the hospital's default portal user: his rights open an old summary.
-    <Fact>
-    Public Sub PortalLinkSignsInTheHospitalsDefaultPortalUser()
-        Const p = "L1P"
-        Seed.Hospital(p & "H", dsAccessFrom:=New Date(2030, 1, 1))
-        Seed.Hospital(p & "X")
-        Seed.All(p)
-        Site.Exec("INSERT INTO users VALUES (@p0, 'Portal')", p & "PU")
-        Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1)", p & "H", p & "PU")
-        Right(p & "H", p & "PU")
-        Dim q = Summary(p, p & "H")
-        Dim token = Uri.EscapeDataString(New Cylaza.Sysatro.CAS.Domain.GenFunction().GetHMACSHA256(p & "IP", "ElAPISession", True))
-
-        Dim html = New Site().Page("Page=DSAPI&HoCode=" & p & "H&Session=" & token & "&" & q)
-        Assert.DoesNotContain(Denied, html)
-        Assert.Contains("DISCHARGE SUMMARY</th>", html)
-        ' a hospital with no portal user: nothing is shown
-        Assert.DoesNotContain("DISCHARGE SUMMARY</th>", New Site().Page("Page=DSAPI&HoCode=" & p & "X&Session=" & token & "&" & q))
     End Sub
 
     ' A template summary: ward/bed, admitting doctor, surgery date and qualification of the admission;

@@ -27,12 +27,18 @@ Public Class GenFunctionTests
         Assert.Contains("Rest " & p, r.Content.ReadAsStringAsync().Result)
     End Sub
 
+    ' The token signs in the hospital's default portal user, whose own access right opens a summary older
+    ' than the hospital's DS-access-from date; a hospital with no portal user gets no summary.
     <Fact>
     Public Sub DsApiTokenSignsThePortalUserInAndAWrongOneFails()
         Const p = "G6A"
+        Seed.Hospital(p & "H", dsAccessFrom:=New Date(2030, 1, 1))
+        Seed.Hospital(p & "X")
         Dim query = SummaryQuery(p)
         Site.Exec("INSERT INTO users VALUES (@p0, 'Portal user')", p & "U")
         Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1)", p & "H", p & "U")
+        Site.Exec("INSERT INTO menu VALUES ('ALLOW_ACCESS_SUMMARY', 'DS', 'S') ON CONFLICT DO NOTHING")
+        Site.Exec("INSERT INTO user_menu VALUES (@p0, @p1, 'ALLOW_ACCESS_SUMMARY')", p & "H", p & "U")
         ' What another system sends: the hex HMAC-SHA256 of the IP number under the key "ElAPISession".
         Dim token As String
         Using h As New Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))
@@ -43,6 +49,7 @@ Public Class GenFunctionTests
         Dim web As New Site()
         Assert.Contains("Rest " & p, web.Page(api & token))
         Assert.Contains("Rest " & p, web.Page(query))   ' the session now holds the portal user
+        Assert.DoesNotContain("Rest " & p, New Site().Page("Page=DSAPI&HoCode=" & p & "X&" & query & "&Session=" & token))
 
         Dim other As New Site()
         Dim html = other.Page(api & token.Substring(1) & "0")

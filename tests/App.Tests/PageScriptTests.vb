@@ -1,7 +1,5 @@
-Imports System.Net.Http
-
-' The page's static markup and script (the string resource) and the server ends its links call:
-' the page method SavePrintcount (Print), the Export postback (Word download).
+' The page's static markup and script (the string resource) and the postback its Export link makes
+' (Word download). The Print link's page method is tested in DischargeSummaryBLLTests.
 Public Class PageScriptTests
 
     ' A summary of admission <prefix>IP for the seeded patient <prefix>PT; returns its DS_SLNO.
@@ -30,18 +28,6 @@ Public Class PageScriptTests
         Dim s = Site.SignedIn("PSAH")
         Assert.Equal(Net.HttpStatusCode.OK, s.Get("/jqueryui/js/jquery.min.js").StatusCode)
         Assert.Equal(Net.HttpStatusCode.OK, s.Get("/jqueryui/js/jquery-ui.min.js").StatusCode)
-    End Sub
-
-    <Fact>
-    Public Sub PrintCountsThroughThePageMethod()
-        Dim dsSlno = Summary("PSB")
-        Dim s = Site.SignedIn("PSBH")
-        Dim body As New StringContent("{""dsslno"":""" & dsSlno & """}", Text.Encoding.UTF8, "application/json")
-
-        Dim r = s.Client.PostAsync(Site.PagePath & "/SavePrintcount", body).Result
-
-        Assert.Equal("{""d"":""True""}", r.Content.ReadAsStringAsync().Result)
-        Assert.Equal(1, CInt(Site.Scalar("SELECT dsn_printcount FROM discharge_summary WHERE ds_slno = @p0", dsSlno)))
     End Sub
 
     <Fact>
