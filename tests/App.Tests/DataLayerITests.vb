@@ -12,7 +12,7 @@ Public Class DataLayerITests
         Return "Pt_No=" & p & "PT&IpNo=" & ipNo & "&DoCode=" & p & "DR&DsSlno=" & ds
     End Function
 
-    Private Shared Sub Right(ByVal mhCode As String, ByVal userCode As String)
+    Friend Shared Sub Right(ByVal mhCode As String, ByVal userCode As String)
         Site.Exec("INSERT INTO menu VALUES ('ALLOW_ACCESS_SUMMARY', 'DS', 'S') ON CONFLICT DO NOTHING")
         Site.Exec("INSERT INTO user_menu VALUES (@p0, @p1, 'ALLOW_ACCESS_SUMMARY')", mhCode, userCode)
     End Sub

@@ -37,8 +37,7 @@ Public Class GenFunctionTests
         Dim query = SummaryQuery(p)
         Site.Exec("INSERT INTO users VALUES (@p0, 'Portal user')", p & "U")
         Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1)", p & "H", p & "U")
-        Site.Exec("INSERT INTO menu VALUES ('ALLOW_ACCESS_SUMMARY', 'DS', 'S') ON CONFLICT DO NOTHING")
-        Site.Exec("INSERT INTO user_menu VALUES (@p0, @p1, 'ALLOW_ACCESS_SUMMARY')", p & "H", p & "U")
+        DataLayerITests.Right(p & "H", p & "U")
         ' What another system sends: the hex HMAC-SHA256 of the IP number under the key "ElAPISession".
         Dim token As String
         Using h As New Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))
