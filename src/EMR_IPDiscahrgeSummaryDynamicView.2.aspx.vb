@@ -398,7 +398,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     If Not Request("BrandNameOnly") = "" AndAlso Request("BrandNameOnly") = "Y" Then
                         strBuilder.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(StrConv(dritem("MedicineName"), VbStrConv.ProperCase)) & "</td>")
                     Else
-                        strBuilder.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(StrConv(dritem("MedicineName"), VbStrConv.ProperCase)) & " (" & HttpUtility.HtmlEncode(StrConv(dritem("GenericName"), VbStrConv.ProperCase)) & ")</td>")
+                        strBuilder.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(StrConv(dritem("MedicineName"), VbStrConv.ProperCase)) & " (" & HttpUtility.HtmlEncode(StrConv(Convert.ToString(dritem("GenericName")), VbStrConv.ProperCase)) & ")</td>")
                     End If
                     strBuilder.AppendLine("<td class='TableData'> " & HttpUtility.HtmlEncode(Convert.ToString(dritem("Dosage"))) & "</td>")
                     strBuilder.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(dritem("Total_Qty"))) & "</td>")

@@ -61,7 +61,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                 PatInfo += "<tr>"
                 PatInfo += "<td width='10%' bgcolor='#F5F5F5'>Patient Name</td>"
                 If Not IsDBNull(dtIpDetail.Rows(0)("PatientName")) Then
-                    PatInfo += "<td width='37%'><strong>" & dtIpDetail.Rows(0)("PatientName").ToString().ToUpper & "</strong></td>"
+                    PatInfo += "<td width='37%'><strong>" & HttpUtility.HtmlEncode(dtIpDetail.Rows(0)("PatientName").ToString().ToUpper) & "</strong></td>"
                 Else
                     PatInfo += "<td width='37%'><strong></strong></td>"
                 End If
@@ -79,7 +79,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                 Else
                     PatInfo += "<td bgcolor='#F5F5F5' class='style1'>Phone No</td>"
                     If Not IsDBNull(dtIpDetail.Rows(0)("PTC_LOPHONE")) Then
-                        PatInfo += " <td><strong>" & dtIpDetail.Rows(0)("PTC_LOPHONE") & "</strong></td>"
+                        PatInfo += " <td><strong>" & HttpUtility.HtmlEncode(dtIpDetail.Rows(0)("PTC_LOPHONE").ToString()) & "</strong></td>"
                     Else
                         PatInfo += " <td><strong></strong></td>"
                     End If
@@ -91,10 +91,10 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                 PatInfo += "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                 If Not IsDBNull(dtIpDetail.Rows(0)("address1")) Then
                     If Request("SidePanel") = "Y" Then
-                        PatInfo += " <td colspan='3'><strong>" & dtIpDetail.Rows(0)("address1") & "</strong></td>"
+                        PatInfo += " <td colspan='3'><strong>" & HttpUtility.HtmlEncode(dtIpDetail.Rows(0)("address1").ToString()) & "</strong></td>"
 
                     Else
-                        PatInfo += " <td><strong>" & StrConv(dtIpDetail.Rows(0)("address1"), VbStrConv.ProperCase) & "</strong></td>"
+                        PatInfo += " <td><strong>" & HttpUtility.HtmlEncode(StrConv(dtIpDetail.Rows(0)("address1"), VbStrConv.ProperCase)) & "</strong></td>"
                     End If
                 Else
                     PatInfo += " <td><strong></strong></td>"
@@ -122,15 +122,15 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                     PatInfo += "<td bgcolor='#F5F5F5' class='style1'></td>"
                     If Not IsDBNull(dtIpDetail.Rows(0)("address2")) Then
                         If Request("SidePanel") = "Y" Then
-                            PatInfo += "<td colspan='1'><strong>" & dtIpDetail.Rows(0)("address2") & ""
+                            PatInfo += "<td colspan='1'><strong>" & HttpUtility.HtmlEncode(dtIpDetail.Rows(0)("address2").ToString()) & ""
                             If Not IsDBNull(dtIpDetail.Rows(0)("address3")) Then
-                                PatInfo += "" & IIf(dtIpDetail.Rows(0)("address3") = "", "", "," & dtIpDetail.Rows(0)("address3")) & "</strong>"
+                                PatInfo += "" & HttpUtility.HtmlEncode(IIf(dtIpDetail.Rows(0)("address3") = "", "", "," & dtIpDetail.Rows(0)("address3"))) & "</strong>"
                             End If
                             PatInfo += "</td>"
                         Else
-                            PatInfo += "<td><strong>" & StrConv(dtIpDetail.Rows(0)("address2"), VbStrConv.ProperCase) & ""
+                            PatInfo += "<td><strong>" & HttpUtility.HtmlEncode(StrConv(dtIpDetail.Rows(0)("address2"), VbStrConv.ProperCase)) & ""
                             If Not IsDBNull(dtIpDetail.Rows(0)("address3")) Then
-                                PatInfo += "" & IIf(dtIpDetail.Rows(0)("address3") = "", "", "," & StrConv(dtIpDetail.Rows(0)("address3"), VbStrConv.ProperCase)) & "</strong>"
+                                PatInfo += "" & HttpUtility.HtmlEncode(IIf(dtIpDetail.Rows(0)("address3") = "", "", "," & StrConv(dtIpDetail.Rows(0)("address3"), VbStrConv.ProperCase))) & "</strong>"
                             End If
                             PatInfo += "</td>"
                         End If
@@ -156,9 +156,9 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                     PatInfo += "<td bgcolor='#F5F5F5' class='style1'></td>"
                     If Not IsDBNull(dtIpDetail.Rows(0)("address2")) Then
 
-                        PatInfo += "<td colspan='1'><strong>" & StrConv(dtIpDetail.Rows(0)("address2"), VbStrConv.ProperCase) & ""
+                        PatInfo += "<td colspan='1'><strong>" & HttpUtility.HtmlEncode(StrConv(dtIpDetail.Rows(0)("address2"), VbStrConv.ProperCase)) & ""
                         If Not IsDBNull(dtIpDetail.Rows(0)("address3")) Then
-                            PatInfo += "" & IIf(dtIpDetail.Rows(0)("address3") = "", "", "," & StrConv(dtIpDetail.Rows(0)("address3"), VbStrConv.ProperCase)) & "</strong>"
+                            PatInfo += "" & HttpUtility.HtmlEncode(IIf(dtIpDetail.Rows(0)("address3") = "", "", "," & StrConv(dtIpDetail.Rows(0)("address3"), VbStrConv.ProperCase))) & "</strong>"
                         End If
                         PatInfo += "</td>"
 
@@ -167,7 +167,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                     End If
                     PatInfo += "<td bgcolor='#F5F5F5'>Date of Discharge</td>"
                     If AprvDateAsDisDate = True Then
-                        DsIpDischarge = IpdBLL.GetDischargeDate(Request("Pt_No").ToString(), Request.QueryString("IpNo").ToString(), "", "", "")
+                        DsIpDischarge = IpdBLL.GetDischargeDate(Request("Pt_No").ToString(), dtIpDetail.Rows(0)("IP_NO").ToString(), "", "", "")
                         If DsIpDischarge.Rows.Count > 0 Then
                             If Not IsDBNull(DsIpDischarge.Rows(0)("ApprovDate")) Then
                                 If Request("SidePanel") = "Y" Or Request("DateOnly") = "Y" Then
@@ -193,7 +193,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                                 PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("DischargeDate"), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
                             End If
                         Else
-                            DsIpDischarge = IpdBLL.GetDischargeDate(Request("Pt_No").ToString(), Request.QueryString("IpNo").ToString(), "", "", "")
+                            DsIpDischarge = IpdBLL.GetDischargeDate(Request("Pt_No").ToString(), dtIpDetail.Rows(0)("IP_NO").ToString(), "", "", "")
                             If Not DsIpDischarge Is Nothing AndAlso DsIpDischarge.Rows.Count > 0 AndAlso Not IsDBNull(DsIpDischarge.Rows(0)("disdate")) Then
                                 If Request("SidePanel") = "Y" Or Request("DateOnly") = "Y" Then
                                     PatInfo += "<td><strong>" & genfunc.GetDateString(DsIpDischarge.Rows(0)("disdate"), "dd/MM/yyyy") & "</strong></td>"
@@ -213,7 +213,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                 PatInfo += "<td bgcolor='#F5F5F5' class='style1'>Mobile No</td>"
 
                 If Not IsDBNull(dtIpDetail.Rows(0)("PTC_MOBILE")) Then
-                    PatInfo += " <td><strong>" & dtIpDetail.Rows(0)("PTC_MOBILE") & "</strong></td>"
+                    PatInfo += " <td><strong>" & HttpUtility.HtmlEncode(dtIpDetail.Rows(0)("PTC_MOBILE").ToString()) & "</strong></td>"
                 Else
                     PatInfo += " <td><strong></strong></td>"
                 End If
@@ -272,7 +272,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                         If Request("CallFrom") = "WEDISCH" And Not Request("Call") = "PREVLOAD" Then
                             DsIpDischarge = IpdBLL.GetMLCNO(Request("Pt_No").ToString(), hidIpNo.Value)
                         Else
-                            DsIpDischarge = IpdBLL.GetMLCNO(Request("Pt_No").ToString(), Request.QueryString("IpNo").ToString())
+                            DsIpDischarge = IpdBLL.GetMLCNO(Request("Pt_No").ToString(), dtIpDetail.Rows(0)("IP_NO").ToString())
 
                         End If
                         If DsIpDischarge.Rows.Count > 0 Then

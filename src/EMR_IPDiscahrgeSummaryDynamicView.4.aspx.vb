@@ -21,7 +21,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
             ' ----------------------------- 1 Start Row -----------------------------
             sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'>Patient ID</td>"
             If Request("IpNo") Is Nothing Then
-                oPRegInfo = oInPatientBLL.GetPatientAdmissonsList(Request("IpNo"))
+                oPRegInfo = oInPatientBLL.GetPatientAdmissonsList(Request("Pt_No"))
                 If oPRegInfo.Rows.Count > 0 Then
                     oInPatientInfo = oInPatientBLL.GetInPatientInfo(oPRegInfo.Rows(0)("IP_NO").ToString())
                     sResultQuery = sResultQuery + "<td><strong>" & System.Web.HttpUtility.HtmlEncode(Request("Pt_No").ToString()) & "</strong></td>"
@@ -45,7 +45,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 sResultQuery = sResultQuery & "<tr>"
                 sResultQuery = sResultQuery & "<td width='10%' bgcolor='#F5F5F5'>Patient Name</td>"
                 If Not IsDBNull(oInPatientInfo.Rows(0)("PatientName")) Then
-                    sResultQuery = sResultQuery + "<td width='37%'><strong>" & oInPatientInfo.Rows(0)("PatientName").ToString().ToUpper() & "</strong></td>"
+                    sResultQuery = sResultQuery + "<td width='37%'><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("PatientName").ToString().ToUpper()) & "</strong></td>"
                 Else
                     sResultQuery = sResultQuery + "<td width='37%'><strong></strong></td>"
                 End If
@@ -61,7 +61,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 sResultQuery = sResultQuery & " <tr>"
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'>Address</td>"
                 If Not IsDBNull(oInPatientInfo.Rows(0)("address1")) Then
-                    sResultQuery = sResultQuery & " <td><strong>" & oInPatientInfo.Rows(0)("address1") & "</strong></td>"
+                    sResultQuery = sResultQuery & " <td><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("address1").ToString()) & "</strong></td>"
                 Else
                     sResultQuery = sResultQuery & " <td><strong></strong></td>"
                 End If
@@ -78,7 +78,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     sResultQuery = sResultQuery & "<tr>"
                     sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'></td>"
                     If Not IsDBNull(oInPatientInfo.Rows(0)("address2")) Then
-                        sResultQuery = sResultQuery & "<td><strong>" & oInPatientInfo.Rows(0)("address2") & IIf(oInPatientInfo.Rows(0)("address3") = "", "", "," & oInPatientInfo.Rows(0)("address3")) & "</strong></td>"
+                        sResultQuery = sResultQuery & "<td><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("address2") & IIf(oInPatientInfo.Rows(0)("address3") = "", "", "," & oInPatientInfo.Rows(0)("address3"))) & "</strong></td>"
                     Else
                         sResultQuery = sResultQuery & "<td><strong></strong></td>"
                     End If
@@ -99,7 +99,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'></td>"
                 If DtathDate = #12:00:00 AM# Then
                     If Not IsDBNull(oInPatientInfo.Rows(0)("address2")) Then
-                        sResultQuery = sResultQuery & "<td colspan='3' ><strong>" & oInPatientInfo.Rows(0)("address2") & IIf(oInPatientInfo.Rows(0)("address3") = "", "", "," & oInPatientInfo.Rows(0)("address3")) & "</strong></td>"
+                        sResultQuery = sResultQuery & "<td colspan='3' ><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("address2") & IIf(oInPatientInfo.Rows(0)("address3") = "", "", "," & oInPatientInfo.Rows(0)("address3"))) & "</strong></td>"
                     Else
                         sResultQuery = sResultQuery & "<td colspan='3'><strong></strong></td>"
                     End If
@@ -111,13 +111,13 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 sResultQuery = sResultQuery & " <tr>"
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'>Mobile No</td>"
                 If Not IsDBNull(oInPatientInfo.Rows(0)("PTC_MOBILE")) Then
-                    sResultQuery = sResultQuery & " <td><strong>" & oInPatientInfo.Rows(0)("PTC_MOBILE") & "</strong></td>"
+                    sResultQuery = sResultQuery & " <td><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("PTC_MOBILE").ToString()) & "</strong></td>"
                 Else
                     sResultQuery = sResultQuery & " <td><strong></strong></td>"
                 End If
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'>Phone No</td>"
                 If Not IsDBNull(oInPatientInfo.Rows(0)("PTC_LOPHONE")) Then
-                    sResultQuery = sResultQuery & " <td><strong>" & oInPatientInfo.Rows(0)("PTC_LOPHONE") & "</strong></td>"
+                    sResultQuery = sResultQuery & " <td><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("PTC_LOPHONE").ToString()) & "</strong></td>"
                 Else
                     sResultQuery = sResultQuery & " <td><strong></strong></td>"
                 End If
@@ -171,7 +171,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
             End If
             Select Case sPage
                 Case "DSAPI"
-                    If oGenFunction.GetHMACSHA256(Request("ipno").ToString(), "ElAPISession", True) = Request("Session").ToString() Then
+                    If oGenFunction.GetHMACSHA256(Request("ipno").ToString(), "ElAPISession", True) = Request("Session").ToString() AndAlso New InPatientBLL().GetInPatientInfo(Request("ipno").ToString()).AsEnumerable().Any(Function(r) r("MH_CODE").ToString() = Request("HoCode")) Then
                         Dim oPortalUserBLL As New PortalUserBLL
                         Dim dtPSetting As DataTable = oPortalUserBLL.GetPortalSettings(Request("HoCode"))
                         If Not IsNothing(dtPSetting) AndAlso dtPSetting.Rows.Count > 0 Then

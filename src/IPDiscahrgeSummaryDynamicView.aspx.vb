@@ -1051,16 +1051,16 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                     If multidoseOption Then
                                         dscontent.AppendLine("<td class='TableData'>" & strDose & "</td>")
                                     Else
-                                        dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("VSN_QTY")) = True Or dr1("VSN_QTY") = 0, "", dr1("VSN_QTY")) & dr1("UomAlias") & "</td>")
+                                        dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("VSN_QTY")) = True OrElse dr1("VSN_QTY") = 0, "", dr1("VSN_QTY")) & dr1("UomAlias") & "</td>")
                                     End If
                                     dscontent.AppendLine("<td class='TableData'>" & strFreq & "</td>")
                                 Else
-                                    dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("VSN_QTY")) = True Or dr1("VSN_QTY") = 0, "", dr1("VSN_QTY")) & dr1("UomAlias") & "</td>")
+                                    dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("VSN_QTY")) = True OrElse dr1("VSN_QTY") = 0, "", dr1("VSN_QTY")) & dr1("UomAlias") & "</td>")
                                     dscontent.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr1("Frequency").ToString) & "</td>")
                                 End If
                                 dscontent.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr1("Route").ToString) & "</td>")
-                                dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("DSN_DAYS")) = True Or dr1("DSN_DAYS") = 0, "", dr1("DSN_DAYS")) & " " & IIf(IsDBNull(dr1("PeriodTypeDesc")) = True, "", dr1("PeriodTypeDesc")) & "</td>")
-                                dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("dsn_Number")) = True Or dr1("dsn_Number") = 0, "", dr1("dsn_Number")) & "</td>")
+                                dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("DSN_DAYS")) = True OrElse dr1("DSN_DAYS") = 0, "", dr1("DSN_DAYS")) & " " & IIf(IsDBNull(dr1("PeriodTypeDesc")) = True, "", dr1("PeriodTypeDesc")) & "</td>")
+                                dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("dsn_Number")) = True OrElse dr1("dsn_Number") = 0, "", dr1("dsn_Number")) & "</td>")
                                 dscontent.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr1("Remarks").ToString) & "</td>")
                                 dscontent.AppendLine("</tr>")
                                 DocSecond = True
@@ -1362,7 +1362,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         End If
                         dscontentApproved.AppendLine("</span>")
 
-                        If IsDBNull(dtdocType.Rows(0)("DTC_DESC")) = False Then
+                        If dtdocType.Rows.Count > 0 AndAlso IsDBNull(dtdocType.Rows(0)("DTC_DESC")) = False Then
 
                             dscontentApproved.AppendLine("</br><span style='font-weight: bold;font-size: 12px;'>" & dtdocType.Rows(0)("DTC_DESC").ToString & "</span>")
                         End If

@@ -41,7 +41,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 _Class = _Class & " data-ipno=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("IP_NO")), "", row("IP_NO")))) & """"
                 _Class = _Class & " data-docode=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("do_code")), "", row("do_code")))) & """"
                 _Class += " data-admdate=""" & CDate(row("AdmitDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & """"
-                _Class = _Class & " data-disdate=""" & IIf(IsDBNull(row("DiscActualDate")), "", CDate(row("DiscActualDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & """"
+                _Class = _Class & " data-disdate=""" & If(IsDBNull(row("DiscActualDate")), "", CDate(row("DiscActualDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & """"
                 _Class = _Class & " data-dsslno=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("DS_SLNO")), "", row("DS_SLNO")))) & """"
 
                 If Request("Call") <> "PREVLOAD" Then
@@ -163,19 +163,19 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
 
                 If Not IsDBNull(DtInfo.Rows(0)("PatientName")) Then
-                    _Name = _Name & "~" & DtInfo.Rows(0)("PatientName").ToString.ToUpper
+                    _Name = _Name & "~" & System.Web.HttpUtility.HtmlEncode(DtInfo.Rows(0)("PatientName").ToString.ToUpper)
                 Else
                     _Name = _Name & "~"
                 End If
 
                 If Not IsDBNull(DtInfo.Rows(0)("PTC_LOPHONE")) Then
-                    _Name = _Name & "~" & DtInfo.Rows(0)("PTC_LOPHONE")
+                    _Name = _Name & "~" & System.Web.HttpUtility.HtmlEncode(DtInfo.Rows(0)("PTC_LOPHONE").ToString)
                 Else
                     _Name = _Name & "~"
                 End If
 
                 If Not IsDBNull(DtInfo.Rows(0)("address1")) Then
-                    _Name = _Name & "~" & StrConv(DtInfo.Rows(0)("address1"), VbStrConv.ProperCase)
+                    _Name = _Name & "~" & System.Web.HttpUtility.HtmlEncode(StrConv(DtInfo.Rows(0)("address1"), VbStrConv.ProperCase))
                 Else
                     _Name = _Name & "~"
                 End If
@@ -191,9 +191,9 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     _Name = _Name & "~"
                 End If
                 If Not IsDBNull(DtInfo.Rows(0)("address2")) Then
-                    _Name = _Name & "~" & StrConv(DtInfo.Rows(0)("address2"), VbStrConv.ProperCase) & ""
+                    _Name = _Name & "~" & System.Web.HttpUtility.HtmlEncode(StrConv(DtInfo.Rows(0)("address2"), VbStrConv.ProperCase)) & ""
                     If Not IsDBNull(DtInfo.Rows(0)("address3")) Then
-                        _Name = _Name & "" & IIf(DtInfo.Rows(0)("address3") = "", "", "," & StrConv(DtInfo.Rows(0)("address3"), VbStrConv.ProperCase))
+                        _Name = _Name & "" & System.Web.HttpUtility.HtmlEncode(IIf(DtInfo.Rows(0)("address3") = "", "", "," & StrConv(DtInfo.Rows(0)("address3"), VbStrConv.ProperCase)))
                     End If
                 Else
                     _Name = _Name & "~"
@@ -208,7 +208,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     If Request("CallFrom") = "WEDISCH" And Request("Call") <> "PREVLOAD" Then
                         dt_pinfo = obj_ipdischarge.GetDischargeDate("", hidIpNo.Value, hidDoCode.Value, "", "")
                     Else
-                        dt_pinfo = obj_ipdischarge.GetDischargeDate(Request("Pt_No").ToString, Request.QueryString("IpNo").ToString, Request.QueryString("DoCode").ToString, Request("CVslno"), Request("TrSlno"))
+                        dt_pinfo = obj_ipdischarge.GetDischargeDate(Request("Pt_No").ToString, DtInfo.Rows(0)("IP_NO").ToString, Request.QueryString("DoCode").ToString, Request("CVslno"), Request("TrSlno"))
                     End If
                     If dt_pinfo.Rows(0)("APPROVED").ToString = "Y" Then
                         If Not dt_pinfo Is Nothing AndAlso Not IsDBNull(dt_pinfo.Rows(0)("disdate")) Then
@@ -225,7 +225,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     End If
                 End If
                 If Not IsDBNull(DtInfo.Rows(0)("PTC_MOBILE")) Then
-                    _Name = _Name & "~" & DtInfo.Rows(0)("PTC_MOBILE")
+                    _Name = _Name & "~" & System.Web.HttpUtility.HtmlEncode(DtInfo.Rows(0)("PTC_MOBILE").ToString)
                 Else
                     _Name = _Name & "~"
                 End If

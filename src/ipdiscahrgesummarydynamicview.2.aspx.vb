@@ -713,11 +713,11 @@ SaveToHtml2:
                                                     If ismulti Then
                                                         htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & strMultiDosage & "</td>")
                                                     Else
-                                                        htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("VSN_QTY")) Or dr("VSN_QTY") = 0, "", dr("VSN_QTY")) & dr("UomAlias").ToString & "</td>")
+                                                        htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("VSN_QTY")) OrElse dr("VSN_QTY") = 0, "", dr("VSN_QTY")) & dr("UomAlias").ToString & "</td>")
 
                                                     End If
                                                 Else
-                                                    htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("VSN_QTY")) Or dr("VSN_QTY") = 0, "", dr("VSN_QTY") & dr("UomAlias").ToString) & "</td>")
+                                                    htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("VSN_QTY")) OrElse dr("VSN_QTY") = 0, "", dr("VSN_QTY") & dr("UomAlias").ToString) & "</td>")
 
                                                 End If
                                             Case "Frequency"
@@ -729,9 +729,9 @@ SaveToHtml2:
                                             Case "Route"
                                                 htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("Route")), "", dr("Route")) & "</td>")
                                             Case "Period"
-                                                htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("DSN_DAYS")) Or dr("DSN_DAYS") = 0, dr("PeriodTypeDesc").ToString, (dr("DSN_DAYS") & " " & (IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc"))))) & "</td>")
+                                                htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("DSN_DAYS")) OrElse dr("DSN_DAYS") = 0, dr("PeriodTypeDesc").ToString, (dr("DSN_DAYS") & " " & (IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc"))))) & "</td>")
                                             Case "Quantity"
-                                                htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("dsn_Number")) Or dr("dsn_Number") = 0, "", dr("dsn_Number")) & "</td>")
+                                                htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("dsn_Number")) OrElse dr("dsn_Number") = 0, "", dr("dsn_Number")) & "</td>")
                                             Case "Remarks"
                                                 htmlstr.AppendLine("<td style='" & ItemPrint.ItemStyle & DischargeAdvicetable.ItemDefaultCellStyle & "'>" & IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")) & "</td>")
                                         End Select
@@ -787,17 +787,17 @@ SaveToHtml2:
                                     If ismulti Then
                                         htmlstr.AppendLine("<td class='TableData DisDosage'>" & strMultiDosage & "</td>")
                                     Else
-                                        htmlstr.AppendLine("<td class='TableData DisDosage'>" & IIf(IsDBNull(dr("VSN_QTY")) Or dr("VSN_QTY") = 0, "", dr("VSN_QTY")) & dr("UomAlias") & "</td>")
+                                        htmlstr.AppendLine("<td class='TableData DisDosage'>" & IIf(IsDBNull(dr("VSN_QTY")) OrElse dr("VSN_QTY") = 0, "", dr("VSN_QTY")) & dr("UomAlias") & "</td>")
                                     End If
 
                                     htmlstr.AppendLine("<td class='TableData DisFrequency'>" & strMultiFreq & "</td>")
                                 Else
-                                    htmlstr.AppendLine("<td class='TableData DisDosage'>" & IIf(IsDBNull(dr("VSN_QTY")) Or dr("VSN_QTY") = 0, "", dr("VSN_QTY") & dr("UomAlias")) & "</td>")
+                                    htmlstr.AppendLine("<td class='TableData DisDosage'>" & IIf(IsDBNull(dr("VSN_QTY")) OrElse dr("VSN_QTY") = 0, "", dr("VSN_QTY") & dr("UomAlias")) & "</td>")
                                     htmlstr.AppendLine("<td class='TableData DisFrequency'>" & IIf(IsDBNull(dr("Frequency")), "", dr("Frequency")) & "</td>")
                                 End If
                                 htmlstr.AppendLine("<td class='TableData DisRoute'>" & IIf(IsDBNull(dr("Route")), "", dr("Route")) & "</td>")
-                                htmlstr.AppendLine("<td class='TableData DisPeriod'>" & IIf(IsDBNull(dr("DSN_DAYS")) Or dr("DSN_DAYS") = 0, dr("PeriodTypeDesc").ToString, (dr("DSN_DAYS") & " " & (IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc"))))) & "</td>")
-                                htmlstr.AppendLine("<td class='TableData DisQuantity'>" & IIf(IsDBNull(dr("dsn_Number")) Or dr("dsn_Number") = 0, "", dr("dsn_Number")) & "</td>")
+                                htmlstr.AppendLine("<td class='TableData DisPeriod'>" & IIf(IsDBNull(dr("DSN_DAYS")) OrElse dr("DSN_DAYS") = 0, dr("PeriodTypeDesc").ToString, (dr("DSN_DAYS") & " " & (IIf(IsDBNull(dr("PeriodTypeDesc")), "", dr("PeriodTypeDesc"))))) & "</td>")
+                                htmlstr.AppendLine("<td class='TableData DisQuantity'>" & IIf(IsDBNull(dr("dsn_Number")) OrElse dr("dsn_Number") = 0, "", dr("dsn_Number")) & "</td>")
                                 htmlstr.AppendLine("<td class='TableData DisRemarks'>" & IIf(IsDBNull(dr("Remarks")), "", dr("Remarks")) & "</td>")
                                 htmlstr.AppendLine("</tr>")
                             Next
@@ -832,11 +832,11 @@ SaveToHtml2:
                                 htmlstr.AppendLine("<tr>")
                                 htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthItemSlno")), "", dr("OthItemSlno")) & "</td>")
                                 htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthMedName")), "", dr("OthMedName")) & "</td>")
-                                htmlstr.AppendLine("<td class='TableData'>" & IIf(dr("OthDosage") = 0, "", dr("OthDosage")) & "</td>")
+                                htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthDosage")) OrElse dr("OthDosage") = 0, "", dr("OthDosage")) & "</td>")
                                 htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthFreq")), "", dr("OthFreq")) & "</td>")
                                 htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthRoute")), "", dr("OthRoute")) & "</td>")
                                 htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthRemark")), "", dr("OthRemark")) & "</td>")
-                                htmlstr.AppendLine("<td class='TableData'>" & IIf(dr("OthPeriod") = 0, "", dr("OthPeriod") & IIf(IsDBNull(dr("OthPeriodTypeDesc")), "", dr("OthPeriodTypeDesc"))) & "</td>")
+                                htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("OthPeriod")) OrElse dr("OthPeriod") = 0, "", dr("OthPeriod") & IIf(IsDBNull(dr("OthPeriodTypeDesc")), "", dr("OthPeriodTypeDesc"))) & "</td>")
                                 htmlstr.AppendLine("</tr>")
                             Next
 

@@ -230,12 +230,12 @@ CREATE TABLE discharge_medicine (
     dsc_medicine   varchar(200),                     -- generic name
     multidosemark  char(1)      NOT NULL DEFAULT 'N',
     uomalias       varchar(20),
-    vsn_qty        numeric      NOT NULL DEFAULT 0,  -- dose
+    vsn_qty        numeric      DEFAULT 0,  -- dose
     frequency      varchar(50),
     route          varchar(50),
-    dsn_days       integer      NOT NULL DEFAULT 0,
+    dsn_days       integer      DEFAULT 0,
     periodtypedesc varchar(20),
-    dsn_number     numeric      NOT NULL DEFAULT 0,  -- quantity
+    dsn_number     numeric      DEFAULT 0,  -- quantity
     remarks        varchar(300)
 );
 
@@ -255,11 +255,11 @@ CREATE TABLE discharge_other_advice (
     ds_slno           bigint       NOT NULL,
     othitemslno       integer      NOT NULL,
     othmedname        varchar(200),
-    othdosage         numeric      NOT NULL DEFAULT 0,
+    othdosage         numeric      DEFAULT 0,
     othfreq           varchar(50),
     othroute          varchar(50),
     othremark         varchar(300),
-    othperiod         integer      NOT NULL DEFAULT 0,
+    othperiod         integer      DEFAULT 0,
     othperiodtypedesc varchar(20),
     PRIMARY KEY (ds_slno, othitemslno)
 );
@@ -389,7 +389,7 @@ CREATE TABLE prescription (
     pr_slno      serial PRIMARY KEY,
     opn_key      bigint       NOT NULL REFERENCES consultation,
     medicinename varchar(200) NOT NULL,
-    genericname  varchar(200) NOT NULL,
+    genericname  varchar(200),
     dosage       varchar(100),
     total_qty    numeric,
     remarks      varchar(300)

@@ -37,6 +37,7 @@ Public Class ClinicalTests
         Diagnosis(opn, 2, 1, "E11.9", "Diabetes mellitus")
         Diagnosis(opn, 1, 0, "I21.0", "Acute myocardial infarction")
         Medicine(opn, "ECOSPRIN", "ASPIRIN", "75 mg OD", 30, "after food")
+        Medicine(opn, "SHELCAL", Nothing)
         Site.Exec("INSERT INTO clinical_summary (ip_no, pt_no, do_code, chiefcomplaints, hospitalcourse) VALUES (@p0, @p1, @p2, 'Chest pain for 2 hours', 'Uneventful PCI')", p & "IP", p & "PT", p & "DR")
         Dim ot = Site.Scalar("INSERT INTO ot_note (ip_no, pt_no, ot_date, oprprocedure, oper_findings, desc_proc, postoper) VALUES (@p0, @p1, '2024-03-03 08:00', 'PTCA to LAD', '90% LAD block', 'Stent placed', 'CAD') RETURNING otnote_code", p & "IP", p & "PT")
         Site.Exec("INSERT INTO ot_note_speciality VALUES (@p0, @p1)", ot, "S" & p & "DR")
@@ -49,7 +50,7 @@ Public Class ClinicalTests
                        "Final Diagnosis", "I21.0 - Acute myocardial infarction", "E11.9 - Diabetes mellitus", "Other Diagnosis", "Mild anaemia",
                        "Chief Complaints", "Chest pain for 2 hours", "Course In Hospital", "Uneventful PCI",
                        "Surgery Details", "03/03/2024", "PTCA to LAD", "Surgical Details", "<td class='TableData'>Medicine</td>", "90% LAD block", "Stent placed", "CAD",
-                       "Advices", "Ecosprin (Aspirin)", "75 mg OD", ">30<", "after food", "Walk daily", "Repeat ECG after 2 weeks"}
+                       "Advices", "Ecosprin (Aspirin)", "Shelcal ()", "75 mg OD", ">30<", "after food", "Walk daily", "Repeat ECG after 2 weeks"}
             Assert.Contains(s, body)
         Next
         Assert.True(body.IndexOf("I21.0") < body.IndexOf("E11.9"), "diagnoses in ICD level order")
@@ -160,12 +161,17 @@ Public Class ClinicalTests
     Public Sub SidePanelShowsTheSameSummaryWithItsResults()
         Const p = "C5S"
         Dim ds = SummaryWithResults(p)
+        IPDischargeTests.Template(p, "ADVICE ON DISCHARGE", "Advice")
+        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I1', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", ds)
+        Site.Exec("UPDATE doctor SET dt_code = NULL WHERE do_code = @p0", p & "DR")   ' a doctor type that is not recorded
 
         Dim html = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&DsSlno=" & ds & "&SidePanel=Y&HIDEOTHERINHEAD=Y")
 
         Dim summary = Site.Part(html, "<div id='DivDischargeSub'", "id='DivDSDoctor'")
         Assert.Contains("Final Diagnosis", summary)
         Assert.Contains("Unstable angina", summary)
+        Assert.Contains("Calcium (Shelcal)", summary)
+        Assert.Contains("<span style='font-weight: bold;font-size: 12px;'>Dr. Dr " & p & "DR</span>", html)
         Dim lab = Site.Part(summary, "<div id='divDsLabResults' >", "</table>")
         Assert.Contains(">Lipid Profile</th>", lab)
         Assert.Contains("<td class='TableData'>HDL</td><td class='TableData'>35</td>", lab)

@@ -23,7 +23,7 @@ Public Class DataLayerITests
         Seed.Hospital(p & "H", "St Mary Hospital", digitalBill:="Y")
         Site.Exec("UPDATE hospital SET MHC_LOADHOSPHEADINDS = 'Y', MHC_ADDRESS3 = 'Kerala', MHC_ADDRESS4 = 'India' WHERE MH_CODE = @p0", p & "H")
         Seed.Doctor(p & "DR", p & "H")
-        Seed.Patient(p & "PT", "ravi kumar", "M", New Date(1980, 5, 1), "ravi@mail.test", "9847012345")
+        Seed.Patient(p & "PT", "baby of latha & ravi", "M", New Date(1980, 5, 1), "ravi@mail.test", "9847012345")
         Seed.Admission(p & "IP", p & "PT", p & "DR", p & "H")
         Site.Exec("INSERT INTO scanned_file_path VALUES (@p0, 'http://files.test/scans')", p & "PT")
         Site.Exec("INSERT INTO doctor_settings VALUES (@p0, '', 'Y')", p & "DR")
@@ -33,7 +33,7 @@ Public Class DataLayerITests
         Dim html = Site.SignedIn(p & "H").Page(q & "&DispDDate=Y&MLC=Y")
 
         For Each s In {"St Mary Hospital", "Main Road<br/> Kochi<br/> Kerala<br/> India<br/>Phone : 0484 111222<br/> Email : info@hosp.test",
-                       "DEPARTMENT OF General Medicine", "Male / 43 Years", "RAVI KUMAR", "0484 222333", "House 1", "Street 2,Town 3",
+                       "DEPARTMENT OF General Medicine", "Male / 43 Years", "BABY OF LATHA &amp; RAVI", "0484 222333", "House 1", "Street 2,Town 3",
                        "01/03/2024 10:30:00 AM", "06/03/2024 10:30:00 AM", "9847012345", "Ward A / B-12",
                        "id=""hdnDigitalBill"" type=""hidden"" value=""Y""", "id=""hdnDocSelEnable"" type=""hidden"" value=""Y""",
                        "<img src='http://files.test/scans/DischargeSummaryFiles/" & p & "PT//xray.jpg'"}
@@ -98,19 +98,26 @@ Public Class DataLayerITests
     <Fact>
     Public Sub TemplateAndDigitalSummaryCarryTheAdmissionsDetails()
         Const p = "L1T"
+        Seed.Patient(p & "PT", "baby of asha & anil")
         Dim inPatientId = Seed.All(p)
         Site.Exec("INSERT INTO inpatient_surgery (INPATIENT_ID, SUD_DATE) VALUES (@p0, '2024-03-02 09:15'), (@p0, '2024-03-03 14:40')", inPatientId)
         Site.Exec("INSERT INTO dept_html_format VALUES (@p0, @p1, @p2)", "D" & p & "DR", "S" & p & "DR", p & ".html")
         Dim path = IO.Path.Combine(IPDischargeTests.SiteHtmlFolder(), p & ".html")
-        IO.File.WriteAllText(path, "<div id='l1t'>[WardBed]|[Consultant]|[SurgDate]|[ConsultantQual]|[PatGenAge]|[DisDate]</div>")
-        Dim html As String
+        IO.File.WriteAllText(path, "<div id='l1t'>[WardBed]|[Consultant]|[SurgDate]|[ConsultantQual]|[PatGenAge]|[DisDate]|[PatName]</div>")
+        Dim q = Summary(p, p & "H")
+        Dim html, notDischarged As String
         Try
-            html = Site.SignedIn(p & "H").Page(Summary(p, p & "H"))
+            html = Site.SignedIn(p & "H").Page(q)
+            ' Not yet discharged and opened without the IP number: the date written on the summary.
+            Site.Exec("UPDATE inpatient SET ipd_dischargedate = NULL WHERE ip_no = @p0", p & "IP")
+            Site.Exec("UPDATE discharge_summary SET disdate = '2024-03-09 14:05', approved = 'Y' WHERE ip_no = @p0", p & "IP")
+            notDischarged = Site.SignedIn(p & "H").Page(q.Replace("IpNo=" & p & "IP&", ""))
         Finally
             IO.File.Delete(path)
         End Try
 
-        Assert.Contains("<div id='l1t'>Ward A/B-12|Dr. Dr " & p & "DR|03/03/2024 02:40:00 PM|MBBS, MD|Male / 43 Years|06/03/2024 10:30:00 AM</div>", html)
+        Assert.Contains("<div id='l1t'>Ward A/B-12|Dr. Dr " & p & "DR|03/03/2024 02:40:00 PM|MBBS, MD|Male / 43 Years|06/03/2024 10:30:00 AM|BABY OF ASHA &amp; ANIL</div>", html)
+        Assert.Contains("|Male / 43 Years|09/03/2024 02:05:00 PM|BABY OF ASHA &amp; ANIL</div>", notDischarged)
         Assert.Contains("id=""hdnEmail"" type=""hidden"" value=""pt@mail.test""", html)
         Assert.Contains("id=""hdnMobile"" type=""hidden"" value=""9800000001""", html)
     End Sub

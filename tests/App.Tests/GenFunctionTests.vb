@@ -34,9 +34,10 @@ Public Class GenFunctionTests
         Const p = "G6A"
         Seed.Hospital(p & "H", dsAccessFrom:=New Date(2030, 1, 1))
         Seed.Hospital(p & "X")
+        Seed.Hospital(p & "Y")
         Dim query = SummaryQuery(p)
         Site.Exec("INSERT INTO users VALUES (@p0, 'Portal user')", p & "U")
-        Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1)", p & "H", p & "U")
+        Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1), (@p2, @p1)", p & "H", p & "U", p & "Y")
         DataLayerITests.Right(p & "H", p & "U")
         ' What another system sends: the hex HMAC-SHA256 of the IP number under the key "ElAPISession".
         Dim token As String
@@ -49,6 +50,8 @@ Public Class GenFunctionTests
         Assert.Contains("Rest " & p, web.Page(api & token))
         Assert.Contains("Rest " & p, web.Page(query))   ' the session now holds the portal user
         Assert.DoesNotContain("Rest " & p, New Site().Page("Page=DSAPI&HoCode=" & p & "X&" & query & "&Session=" & token))
+        ' The token is for an admission of hospital H: it signs in no other hospital's portal user.
+        Assert.Contains("Authentication failed", New Site().Page("Page=DSAPI&HoCode=" & p & "Y&" & query & "&Session=" & token))
 
         Dim other As New Site()
         Dim html = other.Page(api & token.Substring(1) & "0")

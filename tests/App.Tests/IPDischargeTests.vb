@@ -49,6 +49,8 @@ Public Class IPDischargeTests
         Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, uomalias, vsn_qty, frequency, route, dsn_days, periodtypedesc, dsn_number)" &
                   " VALUES (@p0, 'I1', 'CROCIN', 'PARACETAMOL', 'mg', 500, 'TID', 'Oral', 5, 'Days', 15)", ds)
         Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, multidosemark, uomalias) VALUES (@p0, 'I2', 'MIXTARD', 'INSULIN', 'Y', 'U')", ds)
+        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I3', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", ds)
+        Site.Exec("INSERT INTO discharge_other_advice (ds_slno, othitemslno, othmedname, othdosage, othperiod) VALUES (@p0, 1, 'Saline gargle', NULL, NULL)", ds)
         Site.Exec("INSERT INTO discharge_medicine_dose (ds_slno, itemcode, dose_no, itemmultidose, itemmultifreq, itemmultiperiod, itemmultiperioddays)" &
                   " VALUES (@p0, 'I2', 1, 12, 'Morning', 10, 'Days'), (@p0, 'I2', 2, 8, 'Night', 10, 'Days')", ds)
         Panel(ds, p & "DR", p & "DR", 1, "LEFT")
@@ -64,7 +66,8 @@ Public Class IPDischargeTests
                        "Known Allergies", "Penicillin", "Surgeries Done", "02/03/2024", "Bronchoscopy",
                        "Present Illness", "Fever and cough for five days", "Hospital Course", "Improved on antibiotics",
                        "Treatment Given", "IV ceftriaxone", "Condition At Discharge", "Stable, afebrile", "Review after 7 Days",
-                       "Discharge Advice", "Paracetamol (Crocin)", "500mg", "TID", "5 Days", "Insulin (Mixtard)", "12U<br/>8U<br/>", "Morning 10Days<br/>Night 10Days"}
+                       "Discharge Advice", "Paracetamol (Crocin)", "500mg", "TID", "5 Days", "Insulin (Mixtard)", "12U<br/>8U<br/>", "Morning 10Days<br/>Night 10Days",
+                       "Calcium (Shelcal)", "Saline gargle"}
             Assert.Contains(s, html)
         Next
         Dim panelHtml = Site.Part(html, "id='TblDoctor'", "</table>")
@@ -108,12 +111,15 @@ Public Class IPDischargeTests
         Site.Exec("UPDATE inpatient SET ipd_dischargedate = NULL WHERE ip_no = @p0", p & "IP")
         Site.Exec("UPDATE department SET emergency = '0484 112112', departmentphone = '0484 300300' WHERE dp_code = @p0", "D" & p & "DR")
         Site.Exec("INSERT INTO mlc_register VALUES ('MLC-77', @p0, @p1)", p & "PT", p & "IP")
-        Summary(p, New Dictionary(Of String, Object) From {{"disdate", New Date(2024, 3, 9, 14, 5, 0)}, {"approved", "Y"}})
+        Dim ds = Summary(p, New Dictionary(Of String, Object) From {{"disdate", New Date(2024, 3, 9, 14, 5, 0)}, {"approved", "Y"}})
 
         Dim html = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&MLC=Y")
+        Dim withoutIpNo = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&DsSlno=" & ds & "&DoCode=" & p & "DR&MLC=Y")
 
-        Assert.Contains("MLC No</td><td><strong>MLC-77</strong>", html)
-        Assert.Contains("Date of Discharge</td><td><strong>09/03/2024 02:05:00 PM</strong>", html)
+        For Each page In {html, withoutIpNo}
+            Assert.Contains("MLC No</td><td><strong>MLC-77</strong>", page)
+            Assert.Contains("Date of Discharge</td><td><strong>09/03/2024 02:05:00 PM</strong>", page)
+        Next
         Assert.Contains("In case of emergency please contact to : 0484 112112</span>", html)
         Assert.Contains(" , Department phone : 0484 300300</span>", html)
     End Sub

@@ -7,8 +7,9 @@ Public Class TemplateTests
         Seed.All(p)
         Seed.Doctor(p & "AS", p & "H", "Asha " & p, typeDesc:="Junior " & p)
         Seed.Doctor(p & "PR", p & "H", "Priya " & p, qual:="FRCS " & p)
-        IPDischargeTests.Template(p, "TREATMENT", "Treatment Given")
+        IPDischargeTests.Template(p, "TREATMENT", "Treatment Given", "ADVICE ON DISCHARGE", "Advice Given")
         Dim ds = IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"treatment", "Rest " & p}, {"preparedcode", p & "PR"}})
+        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I1', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", ds)
         IPDischargeTests.Panel(ds, p & "DR", p & "DR", 1, "LEFT")
         IPDischargeTests.Panel(ds, p & "DR", p & "AS", 1, "LEFT")
         Dim file = p & ".html"
@@ -20,7 +21,8 @@ Public Class TemplateTests
             "<!--PrintTable DivDocPanel|DOCTORS OF G6T" & vbLf &
             "LeftPanel||Y||width:61%" & vbLf & "Doctor||Y||color:#a1a1a1" & vbLf & "break||Y" & vbLf & "DocType||N" & vbLf & "-->" & vbLf &
             "<!--PrintTable DisApproval|Horizontal" & vbLf &
-            "Caption|Made by G6T~Checked by G6T|Y" & vbLf & "Doctor||Y||color:#b2b2b2" & vbLf & "Qualification||N" & vbLf & "-->")
+            "Caption|Made by G6T~Checked by G6T|Y" & vbLf & "Doctor||Y||color:#b2b2b2" & vbLf & "Qualification||N" & vbLf & "-->" & vbLf &
+            "<!--PrintTable AdviceOnDischarge" & vbLf & "Medicine|Medicine|Y" & vbLf & "Dosage|Dose|Y" & vbLf & "Period|Days|Y" & vbLf & "Quantity|Qty|Y" & vbLf & "-->")
         Dim web = Site.SignedIn(p & "H")
         Dim query = "Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR"
         Dim html, again As String
@@ -36,6 +38,7 @@ Public Class TemplateTests
         ' The placeholders are filled.
         Assert.Contains("<div id='g6head'>Hospital G6TH / PATIENT G6TPT / G6TIP / DISCHARGE SUMMARY</div>", html)
         Assert.Contains("Rest " & p, html)
+        Assert.Contains("<td style=''>Calcium (Shelcal) </td>" & vbLf & "<td style=''></td>" & vbLf & "<td style=''></td>" & vbLf & "<td style=''></td>" & vbLf & "      </tr>", html)
         ' [DivDocPanel]: caption, panel style and the visible fields in order; DocType is hidden.
         Assert.Contains("<div id='DstopPanel' style='font-weight:bold;margin-top:20px;' >DOCTORS OF G6T</div>", html)
         Assert.Contains("<div id='divDsDrPanel' style='width:61%'>", html)

@@ -4,7 +4,7 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
         ' The admission with its patient (age at admission) and admitting doctor.
         Public Function GetInPatientInfo(ByVal ipNo As String) As DataTable
-            Return Core.DataAccess.GetDataTable("SELECT i.INPATIENT_ID AS InPatient_ID, p.PTC_SEX AS Sex," &
+            Return Core.DataAccess.GetDataTable("SELECT i.INPATIENT_ID AS InPatient_ID, i.IP_NO, i.MH_CODE, p.PTC_SEX AS Sex," &
                 " date_part('year', age(i.IPD_ADMITDATE::date, p.PTD_DOB))::integer AS YearAge," &
                 " date_part('month', age(i.IPD_ADMITDATE::date, p.PTD_DOB))::integer AS MonthAge," &
                 " date_part('day', age(i.IPD_ADMITDATE::date, p.PTD_DOB))::integer AS DayAge," &
