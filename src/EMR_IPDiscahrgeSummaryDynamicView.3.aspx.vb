@@ -71,7 +71,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                         If Request("SidePanel") = "Y" Then
                             PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("AdmitDate"), "dd/MM/yyyy") & "</strong></td>"
                         Else
-                            PatInfo += "<td id='tdAdmDate'><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                            PatInfo += "<td id='tdAdmDate'><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                         End If
                     Else
                         PatInfo += "<td><strong></strong></td>"
@@ -108,7 +108,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                         If Request("SidePanel") = "Y" Or Request("DateOnly") = "Y" Then
                             PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("AdmitDate"), "dd/MM/yyyy") & "</strong></td>"
                         Else
-                            PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                            PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("AdmitDate"), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                         End If
                     Else
                         PatInfo += "<td><strong></strong></td>"
@@ -145,7 +145,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                     If Request("DateOnly") = "Y" Then
                         PatInfo += "<td colspan='1'><strong>" & genfunc.GetDateString(DtathDate, "dd/MM/yyyy") & "</strong></td>"
                     Else
-                        PatInfo += "<td colspan='1'><strong>" & genfunc.GetDateString(DtathDate, "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                        PatInfo += "<td colspan='1'><strong>" & genfunc.GetDateString(DtathDate, "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                     End If
 
                 End If
@@ -173,7 +173,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                                 If Request("SidePanel") = "Y" Or Request("DateOnly") = "Y" Then
                                     PatInfo += "<td><strong>" & genfunc.GetDateString(DsIpDischarge.Rows(0)("ApprovDate"), "dd/MM/yyyy") & "</strong></td>"
                                 Else
-                                    PatInfo += "<td><strong>" & genfunc.GetDateString(DsIpDischarge.Rows(0)("ApprovDate"), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                                    PatInfo += "<td><strong>" & genfunc.GetDateString(DsIpDischarge.Rows(0)("ApprovDate"), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                                 End If
                             ElseIf Not IsDBNull(DsIpDischarge.Rows(0)("disdate")) Then
                                 If Request("SidePanel") = "Y" Or Request("DateOnly") = "Y" Then
@@ -190,7 +190,7 @@ dtIpDetail.Rows(0)("MonthAge").ToString() & " Months"), dtIpDetail.Rows(0)("Year
                             If Request("SidePanel") = "Y" Or Request("DateOnly") = "Y" Then
                                 PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("DischargeDate"), "dd/MM/yyyy") & "</strong></td>"
                             Else
-                                PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("DischargeDate"), "dd/MM/yyyy hh:m:ss tt") & "</strong></td>"
+                                PatInfo += "<td><strong>" & genfunc.GetDateString(dtIpDetail.Rows(0)("DischargeDate"), "dd/MM/yyyy hh:mm:ss tt") & "</strong></td>"
                             End If
                         Else
                             DsIpDischarge = IpdBLL.GetDischargeDate(Request("Pt_No").ToString(), dtIpDetail.Rows(0)("IP_NO").ToString(), "", "", "")

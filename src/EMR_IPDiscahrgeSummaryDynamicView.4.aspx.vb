@@ -67,7 +67,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5'>Date of Admission</td>"
                 If Not IsDBNull(oInPatientInfo.Rows(0)("AdmitDate")) Then
-                    sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(CDate(oInPatientInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:m:ss tt") + "</strong></td>"
+                    sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(CDate(oInPatientInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
                 Else
                     sResultQuery = sResultQuery & "<td><strong></strong></td>"
                 End If
@@ -83,7 +83,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         sResultQuery = sResultQuery & "<td><strong></strong></td>"
                     End If
                     sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5'>Death Date</td>"
-                    sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(DtathDate, "dd/MM/yyyy hh:m:ss tt") + "</strong></td>"
+                    sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(DtathDate, "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
 
                 End If
                 sResultQuery = sResultQuery & "</tr>"
@@ -134,9 +134,9 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 sResultQuery = sResultQuery & "<td><strong></strong></td>"
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5'>Date of Discharge</td>"
                 If Not IsDBNull(oInPatientInfo.Rows(0)("DischargeDate")) Then
-                    sResultQuery = sResultQuery & "<td><strong>" + oGenFunction.GetDateString(CDate(oInPatientInfo.Rows(0)("DischargeDate")), "dd/MM/yyyy hh:m:ss tt") + "</strong></td>"
+                    sResultQuery = sResultQuery & "<td><strong>" + oGenFunction.GetDateString(CDate(oInPatientInfo.Rows(0)("DischargeDate")), "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
                 Else
-                    dtDisPatInfo = oIPDischargeBLL.GetDischargeDate(Request("Pt_No").ToString, Request.QueryString("IpNo").ToString, "", "", "")
+                    dtDisPatInfo = oIPDischargeBLL.GetDischargeDate(Request("Pt_No").ToString, oInPatientInfo.Rows(0)("IP_NO").ToString, "", "", "")
                     If Not dtDisPatInfo Is Nothing Then
                         If Not IsDBNull(dtDisPatInfo.Rows(0)("disdate")) Then
                             sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(CDate(dtDisPatInfo.Rows(0)("disdate")), "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
@@ -156,6 +156,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
             GenarateIpPatientInfoOLD = sResultQuery
 
         Catch ex As Exception
+            oGenFunction.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             GenarateIpPatientInfoOLD = Nothing
 
         End Try

@@ -153,7 +153,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 oDrfHospitalBll = objhospitalBll.RetrieveAsDt()
 
             End If
-            objDrSettings = objSetBLL.GetDoctorSettings(Request.Item("DoCode"))
+            objDrSettings = objSetBLL.GetDoctorSettings(strDoCode)
 
             strHospName = oDrfHospitalBll.Rows.Item(0).Item("HospitalName")
             If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress1")) Then
@@ -260,7 +260,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     reader.Close()
                 End If
                 Dim str67890 As String = ""
-                If t23.IndexOf("<!--PDFFORMAT=N-->") > 0 Then
+                If t23.IndexOf("<!--PDFFORMAT=N-->") >= 0 Then
                     str67890 = "N"
                 Else
                     str67890 = "Y"
@@ -1231,7 +1231,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                             If IsValidImage(dima) Then
                                                                 Dim ms As New MemoryStream(dima)
 
-                                                                Dim imageUrl As String = "data:image//png;base64," & Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
+                                                                Dim imageUrl As String = "data:image/png;base64," & Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
                                                                 strDSPrepared.AppendLine(" <span style='" & ptfld.ItemStyle & "' ><img src='" & imageUrl & "' alt=''/></span>")
 
                                                             End If
@@ -1442,7 +1442,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                             If Request.Item("DateOnly") = "Y" Then
                                 t23 = t23.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy"))
                             Else
-                                t23 = t23.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy hh:m:ss tt"))
+                                t23 = t23.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy hh:mm:ss tt"))
                             End If
 
                         Else
@@ -1515,7 +1515,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         Dim errorstr As String = objPdfGenerator.ErrorString
                         If errorstr.Trim.Length > 0 Then
                             Dim fs As FileStream = Nothing
-                            Dim FilePath As String = Server.MapPath("../Errorlog/") & "DIS_" & Date.Now.ToString("ddMMyyyyhhmmss") & ".html"
+                            Dim FilePath As String = Server.MapPath("../Errorlog/") & "DIS_" & Date.Now.ToString("ddMMyyyyHHmmss") & ".html"
                             If Not File.Exists(FilePath) Then
                                 fs = File.Create(FilePath)
                             End If

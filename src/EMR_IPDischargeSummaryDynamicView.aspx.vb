@@ -20,7 +20,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 ' Bytes that are not a recognised image make FromStream throw ArgumentException. A
                 ' null array makes MemoryStream throw ArgumentNullException, which derives from
                 ' it, so both return False. Any other exception reaches the caller.
-                Image.FromStream(ms)
+                Image.FromStream(ms).Dispose()
             End Using
         Catch ex As ArgumentException
             ocommon.AddToLogFile("Method Name : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception Name: " & ex.Message & " Exception Source : " & ex.Source, Nothing, "", "")
@@ -316,12 +316,13 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 Next
             End If
         Catch ex As Exception
+            Dim commonFunction As New GenFunction()
+            commonFunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
     ''' <summary>
-    ''' This returns "True" whenever no exception occurs, whatever UpdatedischargePrintCopy reports,
-    ''' and "Failed" otherwise.
+    ''' This returns "True" when UpdatedischargePrintCopy stores the count, and "Failed" otherwise.
     ''' </summary>
     <WebMethod()>
     Public Shared Function SavePrintcount(dsslno As String) As String
@@ -330,8 +331,9 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Try
             print = _dsdoctor.GetdischargePrintCount(dsslno)
             If _dsdoctor.UpdatedischargePrintCopy(dsslno, print) Then
+                Return True
             End If
-            Return True
+            Return "Failed"
         Catch ex As Exception
             Return "Failed"
         End Try

@@ -320,6 +320,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                         For Each dr As Data.DataRow In dtspclznDr.Select("leftright='LEFT'")
                             If preHDoc2 <> dr("MainDoc_Name") Then
+                                load = 0
                                 For Each dr1 As Data.DataRow In dtspclznDr.Select("leftright='LEFT' and MainDoc_Name='" & dr("MainDoc_Name").ToString.Replace("'", "''") & "'")
                                     Leftdr = dr1("Spc_desc").ToString
                                     If dr("MainDoc_Name") = dr1("ASSTDOC_NAME") Then
@@ -390,6 +391,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         For Each dr As Data.DataRow In dtspclznDr.Select("leftright='RIGHT'")
 
                             If preHDoc2 <> dr("MainDoc_Name") Then
+                                load2 = 0
                                 For Each dr1 As Data.DataRow In dtspclznDr.Select("leftright='RIGHT' and MainDoc_Name='" & dr("MainDoc_Name").ToString.Replace("'", "''") & "'")
                                     Leftdr = dr1("Spc_desc").ToString
                                     If dr("MainDoc_Name") = dr1("ASSTDOC_NAME") Then
@@ -700,6 +702,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                         End If
 
+                        itcount = 0
                         If dtallergies.Rows.Count > 0 Then
                             If dtallergies.Rows.Count > 0 Then
                                 dscontent.AppendLine("<table class='TableData  TableDataHover LeftPanel' style='width:100%;'>")
@@ -1184,6 +1187,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         End If
 
                     End If
+                    dscontent.AppendLine("</table>")
                 Next
 
 
@@ -1311,8 +1315,8 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                     dscontentApproved.AppendLine("</br><span style='font-weight: bold;font-size: 12px;margin-left: 15%;'  class='DS3'>" & dtdocType.Rows(0)("DTC_DESC").ToString & "</span>")
                                 End If
 
-                                dscontentApproved.AppendLine("</div>")
                             End If
+                            dscontentApproved.AppendLine("</div>")
                         Else
 
                             dscontentApproved.AppendLine("<div style='margin-top: 48px;margin-left: 28px;margin-bottom: 20px;'><span style='width: 15%;display: inline-block;'>Approved By</span><span style='font-weight: bold;font-size: 12px;'>Dr. " & dtdischargepatient.Rows(0)("ApprovedDrName").ToString & "</span>")

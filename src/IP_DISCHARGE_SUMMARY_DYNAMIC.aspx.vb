@@ -184,7 +184,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     If Request("DateOnly") = "Y" Then
                         _Name = _Name & "~" & obj_GenFun.GetDateString(CDate(DtInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy")
                     Else
-                        _Name = _Name & "~" & obj_GenFun.GetDateString(CDate(DtInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:m:ss tt")
+                        _Name = _Name & "~" & obj_GenFun.GetDateString(CDate(DtInfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:mm:ss tt")
                     End If
 
                 Else
@@ -202,7 +202,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     If Request("DateOnly") = "Y" Then
                         _Name = _Name & "~" & obj_GenFun.GetDateString(CDate(DtInfo.Rows(0)("DischargeDate")), "dd/MM/yyyy")
                     Else
-                        _Name = _Name & "~" & obj_GenFun.GetDateString(CDate(DtInfo.Rows(0)("DischargeDate")), "dd/MM/yyyy hh:m:ss tt")
+                        _Name = _Name & "~" & obj_GenFun.GetDateString(CDate(DtInfo.Rows(0)("DischargeDate")), "dd/MM/yyyy hh:mm:ss tt")
                     End If
                 Else
                     If Request("CallFrom") = "WEDISCH" And Request("Call") <> "PREVLOAD" Then
@@ -274,7 +274,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
 
                 If SurDate <> Nothing Then
-                    _Name = _Name & "~" & SurDate.ToString("dd/MM/yyyy hh:m:ss tt", CultureInfo.InvariantCulture) & IIf(OTStr <> "", "," & OTStr, "")
+                    _Name = _Name & "~" & SurDate.ToString("dd/MM/yyyy hh:mm:ss tt", CultureInfo.InvariantCulture) & IIf(OTStr <> "", "," & OTStr, "")
                 Else
                     _Name = _Name & "~" & IIf(OTStr <> "", OTStr, "")
                 End If
@@ -310,7 +310,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
 
             If ErrorMessage.Trim.Length > 0 Then
                 Dim _fs As FileStream = Nothing
-                Dim sPath = Server.MapPath("../Errorlog/") & "DIS_" & DateTime.Now.ToString("ddMMyyyyhhmmss") & ".html"
+                Dim sPath = Server.MapPath("../Errorlog/") & "DIS_" & DateTime.Now.ToString("ddMMyyyyHHmmss") & ".html"
                 If (Not File.Exists(sPath)) Then
                     _fs = File.Create(sPath)
                 End If

@@ -210,7 +210,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                             If Not IsDBNull(dr("SURGDATE")) Then
                                 htmlstr.AppendLine("<td class='TableData'> " & CDate((dr("SURGDATE"))).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                             Else
-                                htmlstr.AppendLine("<td class='TableData'> ""</td>")
+                                htmlstr.AppendLine("<td class='TableData'> </td>")
                             End If
                             htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("SURGERY")) = True, "", dr("SURGERY")) & "</td>")
                             htmlstr.AppendLine("</tr>")
@@ -463,7 +463,7 @@ SaveToHtml:
                                 If Not IsDBNull(dr("OT_DATE")) Then
                                     htmlstr.AppendLine("<td class='TableData' style='width:74%;'> " & CDate((dr("OT_DATE"))).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "</td>")
                                 Else
-                                    htmlstr.AppendLine("<td class='TableData' style='width:74%;'> ""</td>")
+                                    htmlstr.AppendLine("<td class='TableData' style='width:74%;'> </td>")
                                 End If
 
                                 htmlstr.AppendLine("</tr>")
