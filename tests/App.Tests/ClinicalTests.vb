@@ -162,7 +162,7 @@ Public Class ClinicalTests
         Const p = "C5S"
         Dim ds = SummaryWithResults(p)
         IPDischargeTests.Template(p, "ADVICE ON DISCHARGE", "Advice")
-        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I1', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", ds)
+        IPDischargeTests.MedicineWithoutAmounts(ds)
         Site.Exec("UPDATE doctor SET dt_code = NULL WHERE do_code = @p0", p & "DR")   ' a doctor type that is not recorded
 
         Dim html = Site.SignedIn(p & "H").Page("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&DsSlno=" & ds & "&SidePanel=Y&HIDEOTHERINHEAD=Y")

@@ -27,6 +27,11 @@ Public Class IPDischargeTests
         Site.Exec("INSERT INTO discharge_doctor (ds_slno, do_code, asst_do_code, docrank, leftright) VALUES (@p0, @p1, @p2, @p3, @p4)", dsSlNo, mainDoc, doc, rank, side)
     End Sub
 
+    ' A medicine of the summary whose dose, days and quantity are not recorded (NULL).
+    Friend Shared Sub MedicineWithoutAmounts(ByVal dsSlNo As Long)
+        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I3', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", dsSlNo)
+    End Sub
+
     <Fact>
     Public Sub FullSummaryShowsSectionsMedicinesPanelAndApprovers()
         Const p = "D2F"
@@ -49,7 +54,7 @@ Public Class IPDischargeTests
         Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, uomalias, vsn_qty, frequency, route, dsn_days, periodtypedesc, dsn_number)" &
                   " VALUES (@p0, 'I1', 'CROCIN', 'PARACETAMOL', 'mg', 500, 'TID', 'Oral', 5, 'Days', 15)", ds)
         Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, multidosemark, uomalias) VALUES (@p0, 'I2', 'MIXTARD', 'INSULIN', 'Y', 'U')", ds)
-        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I3', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", ds)
+        MedicineWithoutAmounts(ds)
         Site.Exec("INSERT INTO discharge_other_advice (ds_slno, othitemslno, othmedname, othdosage, othperiod) VALUES (@p0, 1, 'Saline gargle', NULL, NULL)", ds)
         Site.Exec("INSERT INTO discharge_medicine_dose (ds_slno, itemcode, dose_no, itemmultidose, itemmultifreq, itemmultiperiod, itemmultiperioddays)" &
                   " VALUES (@p0, 'I2', 1, 12, 'Morning', 10, 'Days'), (@p0, 'I2', 2, 8, 'Night', 10, 'Days')", ds)

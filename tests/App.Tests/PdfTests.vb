@@ -15,6 +15,14 @@ Public Class PdfTests
         Return IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", "Viral fever"}})
     End Function
 
+    ' A summary of admission <p>IP (patient <p>PT, named name) with its diagnosis, laid out without a template file.
+    Private Shared Sub PlainSummary(ByVal p As String, ByVal name As String, ByVal diagnosis As String)
+        Seed.Patient(p & "PT", name)
+        Seed.All(p)
+        IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis")
+        IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", diagnosis}})
+    End Sub
+
     Private Shared Function TemplateFile(ByVal p As String) As String
         Return IO.Path.Combine(IPDischargeTests.SiteHtmlFolder(), "DischargeSummaryHtmls", p & ".html")
     End Function
@@ -59,10 +67,7 @@ Public Class PdfTests
     <Fact>
     Public Sub PrintButtonPostbackDownloadsTheShownSummaryAsPdf()
         Const p = "PDB"
-        Seed.Patient(p & "PT", "Yolanda Printbutton")
-        Seed.All(p)
-        IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis")
-        IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", "Dengue fever"}})
+        PlainSummary(p, "Yolanda Printbutton", "Dengue fever")
 
         Dim r = Site.SignedIn(p & "H").PostBack("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR", "btprint")
 
@@ -76,10 +81,7 @@ Public Class PdfTests
     <Fact>
     Public Sub DocDownloadExportSendsTheSummaryAsWordDocument()
         Const p = "PDC"
-        Seed.Patient(p & "PT", "Xavier Worddoc")
-        Seed.All(p)
-        IPDischargeTests.Template(p, "DIAGNOSIS", "Final Diagnosis")
-        IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"dsc_diagnosis", "Typhoid fever"}})
+        PlainSummary(p, "Xavier Worddoc", "Typhoid fever")
 
         Dim r = Site.SignedIn(p & "H").PostBack("Pt_No=" & p & "PT&IpNo=" & p & "IP&DoCode=" & p & "DR&Export=Y&DocDownload=Y", "btnExport")
 

@@ -9,7 +9,7 @@ Public Class TemplateTests
         Seed.Doctor(p & "PR", p & "H", "Priya " & p, qual:="FRCS " & p)
         IPDischargeTests.Template(p, "TREATMENT", "Treatment Given", "ADVICE ON DISCHARGE", "Advice Given")
         Dim ds = IPDischargeTests.Summary(p, New Dictionary(Of String, Object) From {{"treatment", "Rest " & p}, {"preparedcode", p & "PR"}})
-        Site.Exec("INSERT INTO discharge_medicine (ds_slno, itemcode, brand_name, dsc_medicine, vsn_qty, dsn_days, dsn_number) VALUES (@p0, 'I1', 'SHELCAL', 'CALCIUM', NULL, NULL, NULL)", ds)
+        IPDischargeTests.MedicineWithoutAmounts(ds)
         IPDischargeTests.Panel(ds, p & "DR", p & "DR", 1, "LEFT")
         IPDischargeTests.Panel(ds, p & "DR", p & "AS", 1, "LEFT")
         Dim file = p & ".html"
