@@ -1,7 +1,7 @@
 -- Schema of the EMR tables that the discharge summary page reads (PostgreSQL 15).
 -- Loaded by start.sh into a new database; no sample rows.
 
--- ==== Data layer I: hospital, doctors, settings, rights, portal, billing, patients, admissions ====
+-- ==== hospital, doctors, settings, rights, portal, billing, patients, admissions ====
 
 -- Hospital/clinic master (MH_CODE = the session's HoCode) with the hospital's settings.
 CREATE TABLE hospital (
@@ -120,9 +120,7 @@ CREATE TABLE inpatient_surgery (
     SUD_DATE                 timestamp NOT NULL
 );
 
--- ==== end of Data layer I ====
-
--- ==== Data layer II: discharge summaries ====
+-- ==== discharge summaries ====
 
 -- One row per discharge summary (header + the old-style section texts). The column names are the
 -- ones the page reads from IPDischargeBLL.LoadDischargeSummary; a template row's DTC_DBCOLUMNNAME
@@ -300,9 +298,7 @@ CREATE TABLE dept_html_format (
 ALTER TABLE department ADD COLUMN emergency varchar(50), ADD COLUMN departmentphone varchar(50);
 ALTER TABLE hospital ADD COLUMN cpc_dsfootertext text, ADD COLUMN emergency_phno varchar(50);
 
--- ==== end of Data layer II ====
-
--- ==== Data layer II b: discharge summary templates, units, notes, files ====
+-- ==== discharge summary templates, units, notes, files ====
 
 -- The section template of each department: one row per section, printed in dtc_printorder.
 -- dtc_desc names the section the page knows (DIAGNOSIS, COURSE IN HOSPITAL, DEATH DETAILS, ...),
@@ -358,9 +354,7 @@ CREATE TABLE discharge_file (
     ftpfilename varchar(200) NOT NULL
 );
 
--- ==== end of Data layer II b ====
-
--- ==== Data layer III: clinical data ====
+-- ==== clinical data ====
 -- Consultations (encounters) of a patient with a doctor; ip_no is set on an in-patient consultation.
 -- The other diagnosis / advice / investigation are free texts written at the consultation.
 CREATE TABLE consultation (
@@ -459,4 +453,3 @@ CREATE TABLE radiology_report (
     exam_name varchar(200) NOT NULL,
     report    text
 );
--- ==== end of Data layer III ====

@@ -1,5 +1,5 @@
-' Data layer III (issue 5) through the page: the pre-discharge summary (job 9) and the lab and radiology
-' results of a summary (jobs 1 and 8). Each test uses its own prefix for every code it inserts.
+' Clinical data through the page: the pre-discharge summary and the lab and radiology
+' results of a summary. Each test uses its own prefix for every code it inserts.
 Public Class ClinicalTests
 
     ' The pre-discharge template is one for all: every test ensures the same sections with the same headings.
@@ -116,7 +116,7 @@ Public Class ClinicalTests
         Return ds
     End Function
 
-    ' Job 1: the built-in layout puts the results into divLabResults / divRadiologyResults; the request's
+    ' The built-in layout puts the results into divLabResults / divRadiologyResults; the request's
     ' flags shape the lab report.
     <Fact>
     Public Sub SummaryShowsItsAdmissionsLabAndRadiologyResults()
@@ -155,7 +155,7 @@ Public Class ClinicalTests
         Assert.Contains("Informed : Informed to Dr Nair", lab)
     End Sub
 
-    ' Job 8: SidePanel=Y lays the same summary out in the side-panel form, its results in divDsLabResults /
+    ' SidePanel=Y lays the same summary out in the side-panel form, its results in divDsLabResults /
     ' divDsRadiologyResults inside the summary.
     <Fact>
     Public Sub SidePanelShowsTheSameSummaryWithItsResults()

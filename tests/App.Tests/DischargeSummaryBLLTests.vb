@@ -1,4 +1,4 @@
-' DischargeSummaryBLL through the page (issue 4): previous discharges (job 10), the print count, the
+' DischargeSummaryBLL through the page: previous discharges, the print count, the
 ' section template, units / referring doctor / footer / attached files, and the summary chosen by its serials.
 ' Each test uses its own prefix for every code it inserts; IPDischargeTests.Summary / Template insert the rows.
 Public Class DischargeSummaryBLLTests

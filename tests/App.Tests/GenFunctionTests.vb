@@ -1,6 +1,6 @@
 Imports Cylaza.Sysatro.CAS.Domain
 
-' Who may see a summary (job 3) through the page, and the GenFunction rules the page rests on.
+' Who may see a summary through the page, and the GenFunction rules the page rests on.
 Public Class GenFunctionTests
 
     ' A summary of admission <p>IP whose treatment section reads "Rest <p>"; returns the page query.
@@ -38,7 +38,7 @@ Public Class GenFunctionTests
         Dim query = SummaryQuery(p)
         Site.Exec("INSERT INTO users VALUES (@p0, 'Portal user')", p & "U")
         Site.Exec("INSERT INTO portal_settings VALUES (@p0, @p1), (@p2, @p1)", p & "H", p & "U", p & "Y")
-        DataLayerITests.Right(p & "H", p & "U")
+        HospitalAndPatientTests.Right(p & "H", p & "U")
         ' What another system sends: the hex HMAC-SHA256 of the IP number under the key "ElAPISession".
         Dim token As String
         Using h As New Security.Cryptography.HMACSHA256(Text.Encoding.UTF8.GetBytes("ElAPISession"))

@@ -1,5 +1,5 @@
-' The discharge summary view of IPDischargeBLL / DeathDetailsBLL rows, through the page (issue 4:
-' jobs 1, 2 and 11). Each test uses its own prefix for every code it inserts.
+' The discharge summary view of IPDischargeBLL / DeathDetailsBLL rows, through the page: the summary,
+' the death summary and the doctor panel layouts. Each test uses its own prefix for every code it inserts.
 Public Class IPDischargeTests
 
     ' Inserts a discharge_summary row for admission <p>IP of patient <p>PT and doctor <p>DR with the given

@@ -1,7 +1,7 @@
 Imports System.Net.Http
 
-' The downloads PDFGenerator sends, through the page: the PDF print (job 5), the Word export with
-' DocDownload=Y (job 7), and the callers' error path when the renderer fails.
+' The downloads PDFGenerator sends, through the page: the PDF print, the Word export with
+' DocDownload=Y, and the callers' error path when the renderer fails.
 Public Class PdfTests
 
     ' A summary of admission <p>IP (patient <p>PT, named name), whose department prints with a template

@@ -1,4 +1,4 @@
-' Rows of the Data layer I tables for the tests: a hospital, a department with its doctor,
+' Rows of the hospital, doctor and patient tables for the tests: a hospital, a department with its doctor,
 ' a patient and an admission. Re-seeding an existing code leaves the row as it is.
 Public Class Seed
 

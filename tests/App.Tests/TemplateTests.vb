@@ -1,4 +1,4 @@
-' A department mapped to a print template file (job 4), through the page.
+' A department mapped to a print template file, through the page.
 Public Class TemplateTests
 
     <Fact>

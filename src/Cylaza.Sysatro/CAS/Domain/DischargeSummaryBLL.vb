@@ -1,7 +1,7 @@
 Namespace Cylaza.Sysatro.CAS.Domain
 
     ' A discharge summary's template, units, notes, files, print count and the patient's previous
-    ' summaries, read from the "Data layer II b" tables of schema.sql and the summary table of Data layer II.
+    ' summaries, read from the template, unit, note and file tables of schema.sql and its summary table.
     Public Class DischargeSummaryBLL
 
         ' The number of the copy the next print makes: the copies printed so far plus one, so the first

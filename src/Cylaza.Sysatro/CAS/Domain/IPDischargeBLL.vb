@@ -1,7 +1,7 @@
 Namespace Cylaza.Sysatro.CAS.Domain
 
     ' The discharge summary's header row, its doctor panel and its lists (diagnoses, allergies,
-    ' surgeries, medicines, other advice), read from the "Data layer II" tables of schema.sql.
+    ' surgeries, medicines, other advice), read from the discharge summary tables of schema.sql.
     Public Class IPDischargeBLL
 
         Public Function LoadDischargeAllergies(ByVal ptNo As String) As DataTable

@@ -1,7 +1,7 @@
-' Data layer I (issue 3) through the page: hospital header, patient table, doctor's department,
+' Hospital, doctor and patient data through the page: hospital header, patient table, doctor's department,
 ' hospital settings, menu rights, digital-bill flag, scanned file path (the portal user: GenFunctionTests).
 ' Each test uses its own prefix for every code it inserts.
-Public Class DataLayerITests
+Public Class HospitalAndPatientTests
 
     Private Const Denied As String = "No Rights to access Discharge summary"
 
