@@ -20,7 +20,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
     Public Sub LoadDischargeSummary()
         Dim strUtc_desc As String
         Dim objDisch_Serv As New IPDischargeBLL
-        Dim oDrfHospitalBll As New DataTable
+        Dim dtHospital As New DataTable
         Dim objhospitalBll As New HospitalBLL
         Dim oDsIP As New DataTable
         Dim strDepartmentDischarge As New Text.StringBuilder
@@ -41,7 +41,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Dim dtReffDoctor As New DataTable
         Dim SingleDoc As Integer = 0
         Dim SingleDocRight As Integer = 0
-        Dim dds As String = ""
+        Dim strSpcDesc As String = ""
         Dim strIpNo As String = Request.Item("IpNo")
         Dim strDsSlNo As Long = Val(Request.Item("DsSlno"))
         Dim strPt_No As String = Request.Item("Pt_No")
@@ -67,8 +67,8 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Dim FldDoctorPanel As New PrintTable
         Dim FldDisApp As New PrintTable
         Dim FldDivDeath As New PrintTable
-        Dim LastTbl As New PrintTable
-        Dim MultiDocType As String = ""
+        Dim FldDisAdvice As New PrintTable
+        Dim strEntryMode As String = ""
         Dim objDrSettings As New DoctorSettingsDto
         Dim strSpCode As String = ""
         Dim strMainOrdr As String = ""
@@ -148,63 +148,63 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
             imgPdfPrint.Visible = False
             If oDsIP.Rows.Count > 0 Then
-                oDrfHospitalBll = objhospitalBll.RetrieveAsDt(oCriteria, oDsIP.Rows(0).Item("DSC_MHCODE").ToString)
+                dtHospital = objhospitalBll.RetrieveAsDt(oCriteria, oDsIP.Rows(0).Item("DSC_MHCODE").ToString)
             Else
-                oDrfHospitalBll = objhospitalBll.RetrieveAsDt()
+                dtHospital = objhospitalBll.RetrieveAsDt()
 
             End If
             objDrSettings = objSetBLL.GetDoctorSettings(strDoCode)
 
-            strHospName = oDrfHospitalBll.Rows.Item(0).Item("HospitalName")
-            If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress1")) Then
-                strHospFullAddr = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress1")
-                strHospadr1 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress1")
+            strHospName = dtHospital.Rows.Item(0).Item("HospitalName")
+            If Not IsDBNull(dtHospital.Rows.Item(0).Item("HospitalAddress1")) Then
+                strHospFullAddr = dtHospital.Rows.Item(0).Item("HospitalAddress1")
+                strHospadr1 = dtHospital.Rows.Item(0).Item("HospitalAddress1")
             End If
-            If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress2")) Then
+            If Not IsDBNull(dtHospital.Rows.Item(0).Item("HospitalAddress2")) Then
                 If strHospFullAddr.Trim.Length > 0 Then
-                    strHospFullAddr = strHospFullAddr + "<br/> " & oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress2")
-                    strHospadr2 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress2")
+                    strHospFullAddr = strHospFullAddr + "<br/> " & dtHospital.Rows.Item(0).Item("HospitalAddress2")
+                    strHospadr2 = dtHospital.Rows.Item(0).Item("HospitalAddress2")
                 Else
-                    strHospFullAddr = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress2")
-                    strHospadr2 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress2")
+                    strHospFullAddr = dtHospital.Rows.Item(0).Item("HospitalAddress2")
+                    strHospadr2 = dtHospital.Rows.Item(0).Item("HospitalAddress2")
                 End If
             End If
 
-            If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress3")) Then
+            If Not IsDBNull(dtHospital.Rows.Item(0).Item("HospitalAddress3")) Then
                 If strHospFullAddr.Trim.Length > 0 Then
-                    strHospFullAddr = strHospFullAddr + "<br/> " & oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress3")
-                    strHospadr3 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress3")
+                    strHospFullAddr = strHospFullAddr + "<br/> " & dtHospital.Rows.Item(0).Item("HospitalAddress3")
+                    strHospadr3 = dtHospital.Rows.Item(0).Item("HospitalAddress3")
                 Else
-                    strHospFullAddr = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress3")
-                    strHospadr3 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress3")
+                    strHospFullAddr = dtHospital.Rows.Item(0).Item("HospitalAddress3")
+                    strHospadr3 = dtHospital.Rows.Item(0).Item("HospitalAddress3")
 
                 End If
             End If
-            If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress4")) Then
+            If Not IsDBNull(dtHospital.Rows.Item(0).Item("HospitalAddress4")) Then
                 If strHospFullAddr.Trim.Length > 0 Then
-                    strHospFullAddr = strHospFullAddr + "<br/> " & oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress4")
-                    strHospadr4 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress4")
+                    strHospFullAddr = strHospFullAddr + "<br/> " & dtHospital.Rows.Item(0).Item("HospitalAddress4")
+                    strHospadr4 = dtHospital.Rows.Item(0).Item("HospitalAddress4")
                 Else
-                    strHospFullAddr = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress4")
-                    strHospadr4 = oDrfHospitalBll.Rows.Item(0).Item("HospitalAddress4")
+                    strHospFullAddr = dtHospital.Rows.Item(0).Item("HospitalAddress4")
+                    strHospadr4 = dtHospital.Rows.Item(0).Item("HospitalAddress4")
                 End If
             End If
-            If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalPhone")) Then
+            If Not IsDBNull(dtHospital.Rows.Item(0).Item("HospitalPhone")) Then
                 If strHospFullAddr.Trim.Length > 0 Then
-                    strHospFullAddr = strHospFullAddr + "<br/>Phone : " & oDrfHospitalBll.Rows.Item(0).Item("HospitalPhone")
-                    strHospadrPh = oDrfHospitalBll.Rows.Item(0).Item("HospitalPhone")
+                    strHospFullAddr = strHospFullAddr + "<br/>Phone : " & dtHospital.Rows.Item(0).Item("HospitalPhone")
+                    strHospadrPh = dtHospital.Rows.Item(0).Item("HospitalPhone")
                 Else
-                    strHospFullAddr = "<br/>Phone: " & oDrfHospitalBll.Rows.Item(0).Item("HospitalPhone")
-                    strHospadrPh = oDrfHospitalBll.Rows.Item(0).Item("HospitalPhone")
+                    strHospFullAddr = "<br/>Phone: " & dtHospital.Rows.Item(0).Item("HospitalPhone")
+                    strHospadrPh = dtHospital.Rows.Item(0).Item("HospitalPhone")
                 End If
             End If
-            If Not IsDBNull(oDrfHospitalBll.Rows.Item(0).Item("HospitalEmail")) Then
+            If Not IsDBNull(dtHospital.Rows.Item(0).Item("HospitalEmail")) Then
                 If strHospFullAddr.Trim.Length > 0 Then
-                    strHospFullAddr = strHospFullAddr + "<br/> Email : " & oDrfHospitalBll.Rows.Item(0).Item("HospitalEmail")
-                    strHospadrMl = oDrfHospitalBll.Rows.Item(0).Item("HospitalEmail")
+                    strHospFullAddr = strHospFullAddr + "<br/> Email : " & dtHospital.Rows.Item(0).Item("HospitalEmail")
+                    strHospadrMl = dtHospital.Rows.Item(0).Item("HospitalEmail")
                 Else
-                    strHospFullAddr = "Email : " & oDrfHospitalBll.Rows.Item(0).Item("HospitalEmail")
-                    strHospadrMl = oDrfHospitalBll.Rows.Item(0).Item("HospitalEmail")
+                    strHospFullAddr = "Email : " & dtHospital.Rows.Item(0).Item("HospitalEmail")
+                    strHospadrMl = dtHospital.Rows.Item(0).Item("HospitalEmail")
                 End If
             End If
 
@@ -252,20 +252,20 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         RunScript("$('#imgPrint').hide();", True)
                     End If
                 End If
-                Dim t23 As String = ""
+                Dim strHtmlTemplate As String = ""
                 If OldDischformats Or NewDischformats Then
 
                     Dim reader As StreamReader = objFileInfo.OpenText()
-                    t23 = Server.HtmlDecode(reader.ReadToEnd())
+                    strHtmlTemplate = Server.HtmlDecode(reader.ReadToEnd())
                     reader.Close()
                 End If
-                Dim str67890 As String = ""
-                If t23.IndexOf("<!--PDFFORMAT=N-->") >= 0 Then
-                    str67890 = "N"
+                Dim strPdfFormat As String = ""
+                If strHtmlTemplate.IndexOf("<!--PDFFORMAT=N-->") >= 0 Then
+                    strPdfFormat = "N"
                 Else
-                    str67890 = "Y"
+                    strPdfFormat = "Y"
                 End If
-                If str67890 = "N" Then
+                If strPdfFormat = "N" Then
                     RunScript("$('#imgPdfPrint').hide();", True)
                     RunScript("$('#imgPrint').show();", True)
                     imgPdfPrint.Visible = False
@@ -276,39 +276,39 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     RunScript("$('#imgPrint').hide();", True)
                 End If
                 If MortalityReport Then
-                    t23 = t23.Replace("[deathflag]", "0")
+                    strHtmlTemplate = strHtmlTemplate.Replace("[deathflag]", "0")
                 End If
 
                 Dim oDoc As New DataTable
                 oDoc = objDoc.GetDoctorInfo(oDsIP.Rows.Item(0).Item("DO_CODE").ToString)
                 If oDoc.Rows.Count > 0 Then
-                    t23 = t23.Replace("[AdmitDoctor]", oDoc.Rows.Item(0).Item("Doc_Name").ToString)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[AdmitDoctor]", oDoc.Rows.Item(0).Item("Doc_Name").ToString)
                 Else
-                    t23 = t23.Replace("[AdmitDoctor]", "")
+                    strHtmlTemplate = strHtmlTemplate.Replace("[AdmitDoctor]", "")
                 End If
 
                 Dim MultiDoc1 As New DataTable
 
-                Dim Doc1, Doc2 As String
+                Dim strAsstDocBold, strMainDocQualBold As String
 
                 If Request.Item("SidePanel") = "Y" Then
-                    Doc1 = "<b>"
-                    Doc2 = ""
+                    strAsstDocBold = "<b>"
+                    strMainDocQualBold = ""
                 Else
-                    Doc1 = ""
-                    Doc2 = "<b>"
+                    strAsstDocBold = ""
+                    strMainDocQualBold = "<b>"
                 End If
 
 
                 If Not IsDBNull(oDsIP.Rows(0)("EntryMode")) Then
                     If oDsIP.Rows(0)("EntryMode") = "N" Then
-                        MultiDocType = "N"
+                        strEntryMode = "N"
                     Else
-                        MultiDocType = "O"
+                        strEntryMode = "O"
                     End If
 
                 Else
-                    MultiDocType = "O"
+                    strEntryMode = "O"
                 End If
                 Dim chkDeptDoctor As String = "N"
                 If Len(Request.Item("DeptOnly")) > 0 Then
@@ -318,18 +318,18 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     End If
 
                 End If
-                If MultiDocType = "N" Then
+                If strEntryMode = "N" Then
                     MultiDoc1 = objDisch_Serv.LoadDepartmentDoctorsList(Val(oDsIP.Rows.Item(0).Item("Ds_slno").ToString), strIpNo, chkDeptDoctor)
                 Else
                     MultiDoc1 = objDisch_Serv.LoadDepartmentDoctors(Val(oDsIP.Rows.Item(0).Item("Ds_slno").ToString), strIpNo, chkDeptDoctor)
                 End If
-                If t23 <> "" Then
-                    printTables = objGenFun.GetPrintTable(t23)
+                If strHtmlTemplate <> "" Then
+                    printTables = objGenFun.GetPrintTable(strHtmlTemplate)
                     FldDoctorPanel = printTables.GetPrintTable("[DivDocPanel]")
                 End If
 
                 If Request.Item("PanelType") = "Y" Then
-                    LoadDepartmentPanel(printTables, FldDoctorPanel, MultiDoc1, strMainOrdr, MultiDocType, strDoctorHTML, chkDeptDoctor)
+                    LoadDepartmentPanel(printTables, FldDoctorPanel, MultiDoc1, strMainOrdr, strEntryMode, strDoctorHTML, chkDeptDoctor)
                 Else
                     If MultiDoc1.Rows.Count > 0 Then
 
@@ -381,7 +381,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                         End If
 
-                        Dim strPreDoc As String = ""
+                        Dim strPreSpcDesc As String = ""
                         If printTables.PrintTables.Count > 0 Then
 
                             strDoctorHTML.AppendLine("<div id='DstopPanel' style='font-weight:bold;margin-top:20px;' >[DocPanel]</div>")
@@ -414,7 +414,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                                         For Each row1 As DataRow In MultiDoc1.Select("leftright='LEFT' and MainDoc_Name='" & row("MainDoc_Name").ToString.Replace("'", "''") & "'", strMainOrdr)
 
-                                            dds = row1("Spc_desc").ToString
+                                            strSpcDesc = row1("Spc_desc").ToString
 
                                             If row("MainDoc_Name") = row1("ASSTDOC_NAME") Then
 
@@ -422,16 +422,16 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                     If ptfld.Visible = True Then
                                                         Select Case ptfld.Id
                                                             Case "SpecName"
-                                                                If dds <> strPreDoc Then
-                                                                    strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "'  ><b>" & dds & "</b></span>")
+                                                                If strSpcDesc <> strPreSpcDesc Then
+                                                                    strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "'  ><b>" & strSpcDesc & "</b></span>")
                                                                 End If
-                                                                strPreDoc = dds
+                                                                strPreSpcDesc = strSpcDesc
                                                             Case "Doctor"
                                                                 strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "' ><b>Dr. " & row("MainDoc_Name") & " </b></span>")
                                                             Case "break"
                                                                 strDoctorHTML.AppendLine(" <br/>")
                                                             Case "Qualification"
-                                                                If MultiDocType = "N" Then
+                                                                If strEntryMode = "N" Then
                                                                     strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "' > <b>" & row("MainDocQual") & "  </b></span>")
                                                                 Else
 
@@ -483,12 +483,12 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                     End If
                                 Next
                                 strDoctorHTML.AppendLine("<div id='TblDoctorRight' style='float:Left;" & strRightPanl & "' >")
-                                strPreDoc = ""
+                                strPreSpcDesc = ""
                                 For Each row As DataRow In MultiDoc1.Select("leftright='RIGHT'", strMainOrdr)
                                     If strpreMainDoc <> row("MainDoc_Name") Then
 
                                         For Each row1 As DataRow In MultiDoc1.Select("leftright='RIGHT' and MainDoc_Name='" & row("MainDoc_Name").ToString.Replace("'", "''") & "'", strMainOrdr)
-                                            dds = row1("Spc_desc").ToString
+                                            strSpcDesc = row1("Spc_desc").ToString
                                             If row("MainDoc_Name") = row1("ASSTDOC_NAME") Then
 
                                                 For Each ptfld As PrintField In FldDoctorPanel.Fields
@@ -499,7 +499,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                                     strDoctorHTML.AppendLine(" <span ></span><br/>")
 
                                                                 Else
-                                                                    strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "'  ><b>" & dds & "</b></span><br/>")
+                                                                    strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "'  ><b>" & strSpcDesc & "</b></span><br/>")
 
                                                                 End If
                                                             Case "Doctor"
@@ -507,7 +507,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                             Case "break"
                                                                 strDoctorHTML.AppendLine(" <br/>")
                                                             Case "Qualification"
-                                                                If MultiDocType = "N" Then
+                                                                If strEntryMode = "N" Then
                                                                     strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "' > <b>" & row("MainDocQual") & "  </b></span>")
                                                                 Else
                                                                     strDoctorHTML.AppendLine(" <span style='" & ptfld.ItemStyle & "'><b>" & row("MAINDOC_QUAL") & "</b>  </span>")
@@ -563,7 +563,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 If strpreMainDoc <> row("MainDoc_Name") Then
 
                                     For Each row1 As DataRow In MultiDoc1.Select("leftright='LEFT' and MainDoc_Name='" & row("MainDoc_Name").ToString.Replace("'", "''") & "'")
-                                        dds = row1("Spc_desc").ToString
+                                        strSpcDesc = row1("Spc_desc").ToString
 
                                         If row("MainDoc_Name") = row1("ASSTDOC_NAME") Then
                                             strDoctorHTML.AppendLine("<tr style='height:20px'>")
@@ -571,13 +571,13 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                             strDoctorHTML.AppendLine("</tr>")
                                             If objOldHsB.DrQualificationNewline = "Y" Then
                                                 strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'><b>Dr. " & row("MainDoc_Name") & " </b></td></tr>")
-                                                If MultiDocType = "N" Then
-                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & Doc2 & "" & row("MainDocQual") & " </td></tr>")
+                                                If strEntryMode = "N" Then
+                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & row("MainDocQual") & " </td></tr>")
                                                 Else
-                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & Doc2 & "" & row("MAINDOC_QUAL") & " </td></tr>")
+                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & row("MAINDOC_QUAL") & " </td></tr>")
                                                 End If
                                             Else
-                                                If MultiDocType = "N" Then
+                                                If strEntryMode = "N" Then
 
                                                     strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'><b>Dr. " & row("MainDoc_Name") & " " & row("MainDocQual") & " </b></td></tr>")
                                                 Else
@@ -592,9 +592,9 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                             SingleDoc = 1
                                         End If
                                     Next
-                                    If SingleDoc = 0 And MultiDocType = "N" Then
+                                    If SingleDoc = 0 And strEntryMode = "N" Then
                                         strDoctorHTML.AppendLine("<tr style='height:20px'>")
-                                        strDoctorHTML.AppendLine("<th style='width:30%;text-align:left;'><u>" & dds & " </u></th>")
+                                        strDoctorHTML.AppendLine("<th style='width:30%;text-align:left;'><u>" & strSpcDesc & " </u></th>")
                                         strDoctorHTML.AppendLine("</tr>")
                                     End If
                                 End If
@@ -603,10 +603,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                     strDoctorHTML.AppendLine("<tr style='height:20px'>")
 
                                     If objOldHsB.DrQualificationNewline = "Y" Then
-                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & Doc1 & "Dr. " & row("ASSTDOC_NAME") & " </td></tr>")
+                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "Dr. " & row("ASSTDOC_NAME") & " </td></tr>")
                                         strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & row("Doc_Qual") & " </td>")
                                     Else
-                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & Doc1 & "Dr. " & row("ASSTDOC_NAME") & " " & row("Doc_Qual") & " </td>")
+                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "Dr. " & row("ASSTDOC_NAME") & " " & row("Doc_Qual") & " </td>")
                                     End If
                                     strDoctorHTML.AppendLine("</tr>")
                                     strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & row("DTC_DESC") & " </td></tr>")
@@ -627,7 +627,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                             For Each row As DataRow In MultiDoc1.Select("leftright='RIGHT'")
                                 If strpreMainDoc <> row("MainDoc_Name") Then
                                     For Each row1 As DataRow In MultiDoc1.Select("leftright='RIGHT' and MainDoc_Name='" & row("MainDoc_Name").ToString.Replace("'", "''") & "'")
-                                        dds = row1("Spc_desc").ToString
+                                        strSpcDesc = row1("Spc_desc").ToString
                                         If row("MainDoc_Name") = row1("ASSTDOC_NAME") Then
                                             strDoctorHTML.AppendLine("<tr style='height:20px'>")
                                             If Request.Item("SingleDept") = "Y" Then
@@ -640,13 +640,13 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                             strDoctorHTML.AppendLine("</tr>")
                                             If objOldHsB.DrQualificationNewline = "Y" Then
                                                 strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'><b>Dr. " & row("MainDoc_Name") & "  </b></td></tr>")
-                                                If MultiDocType = "N" Then
-                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & Doc2 & "" & row("MainDocQual") & " </td></tr>")
+                                                If strEntryMode = "N" Then
+                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & row("MainDocQual") & " </td></tr>")
                                                 Else
-                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & Doc2 & "" & row("MAINDOC_QUAL") & " </td></tr>")
+                                                    strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & row("MAINDOC_QUAL") & " </td></tr>")
                                                 End If
                                             Else
-                                                If MultiDocType = "N" Then
+                                                If strEntryMode = "N" Then
 
                                                     strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'><b>Dr. " & row("MainDoc_Name") & " " & row("MainDocQual") & " </b></td></tr>")
                                                 Else
@@ -664,9 +664,9 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                     Next
                                     If Request.Item("SingleDept") = "Y" Then
                                     Else
-                                        If SingleDocRight = 0 And MultiDocType = "N" Then
+                                        If SingleDocRight = 0 And strEntryMode = "N" Then
                                             strDoctorHTML.AppendLine("<tr style='height:20px'>")
-                                            strDoctorHTML.AppendLine("<th style='width:30%;text-align:left;'><u>" & dds & " </u></th>")
+                                            strDoctorHTML.AppendLine("<th style='width:30%;text-align:left;'><u>" & strSpcDesc & " </u></th>")
 
                                             strDoctorHTML.AppendLine("</tr>")
                                         End If
@@ -677,10 +677,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                     strDoctorHTML.AppendLine("<tr style='height:20px'>")
 
                                     If objOldHsB.DrQualificationNewline = "Y" Then
-                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & Doc1 & "Dr. " & row("ASSTDOC_NAME") & " </td></tr>")
+                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "Dr. " & row("ASSTDOC_NAME") & " </td></tr>")
                                         strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & row("Doc_Qual") & " </td>")
                                     Else
-                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & Doc1 & "Dr. " & row("ASSTDOC_NAME") & " " & row("Doc_Qual") & " </td>")
+                                        strDoctorHTML.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "Dr. " & row("ASSTDOC_NAME") & " " & row("Doc_Qual") & " </td>")
                                     End If
                                     strDoctorHTML.AppendLine("</tr>")
                                     strDoctorHTML.AppendLine("<tr><td style='width:30%;text-align:left;'>" & row("DTC_DESC") & " </td></tr>")
@@ -1031,31 +1031,31 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 If OldDischformats Or NewDischformats Then
 
                     DivArrange = True
-                    printTables = objGenFun.GetPrintTable(t23)
+                    printTables = objGenFun.GetPrintTable(strHtmlTemplate)
 
-                    If t23 <> "" And MortalityReport = True Then
+                    If strHtmlTemplate <> "" And MortalityReport = True Then
                         FldDivDeath = printTables.GetPrintTable("[DivDeath]")
                     End If
 
-                    LastTbl = printTables.GetPrintTable("[AdviceOnDischarge]")
+                    FldDisAdvice = printTables.GetPrintTable("[AdviceOnDischarge]")
 
                 End If
-                Dim Astr As String = "N"
-                If t23.IndexOf("<!--[sPrescCapital=Y]-->") > 0 Then
-                    Astr = "Y"
+                Dim sPrescCapital As String = "N"
+                If strHtmlTemplate.IndexOf("<!--[sPrescCapital=Y]-->") > 0 Then
+                    sPrescCapital = "Y"
                 End If
-                strDepartmentDischarge.Append(LoadDSContent(dtDepHead, oDsIP, strDoCode, strIpNo, _strDisDtls, DivArrange, MortalityReport, FldDivDeath, LastTbl, Astr))
+                strDepartmentDischarge.Append(LoadDSContent(dtDepHead, oDsIP, strDoCode, strIpNo, _strDisDtls, DivArrange, MortalityReport, FldDivDeath, FldDisAdvice, sPrescCapital))
 
                 If Not IsDBNull(oDsIP.Rows(0).Item("DSC_EMPPREPARED")) Then
                     strDSC_Empprepared = oDsIP.Rows(0).Item("DSC_EMPPREPARED")
                 End If
-                Dim dthealth As New DataTable
+                Dim dtEmergencyContact As New DataTable
                 Dim dtdoctype As New DataTable
                 Dim strPreparedBy As String = ""
                 If Not IsDBNull(oDsIP.Rows(0).Item("PreparedDrName")) Or Not IsDBNull(oDsIP.Rows(0).Item("SignedDrName")) Or Not IsDBNull(oDsIP.Rows(0).Item("ApprovedDrName")) Or Not IsDBNull(oDsIP.Rows(0).Item("PREPAREDCODE")) Then
                     If NewDischformats Or OldDischformats Then
 
-                        printTables = objGenFun.GetPrintTable(t23)
+                        printTables = objGenFun.GetPrintTable(strHtmlTemplate)
                         FldDisApp = printTables.GetPrintTable("[DisApproval]")
 
                         If printTables.PrintTables.Count > 0 AndAlso Not FldDisApp Is Nothing Then
@@ -1222,16 +1222,14 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                 End If
                                             Case "Signature"
                                                 If oDsIP.Rows(0).Item("DSC_SIGNAUTH").ToString = "Y" Then
-                                                    Dim dima As Byte()
+                                                    Dim bytSignature As Byte()
                                                     Dim dtSign As New DataTable
                                                     dtSign = doctorbll.GetDoctorSignature(oDsIP.Rows(0).Item("APPROVEDCODE").ToString)
                                                     If dtSign.Rows.Count > 0 Then
                                                         If Not IsDBNull(dtSign.Rows(0).Item("sig")) AndAlso CType(dtSign.Rows(0).Item("sig"), Byte()).Length > 0 Then
-                                                            dima = dtSign.Rows(0).Item("SIG")
-                                                            If IsValidImage(dima) Then
-                                                                Dim ms As New MemoryStream(dima)
-
-                                                                Dim imageUrl As String = "data:image/png;base64," & Convert.ToBase64String(ms.ToArray(), 0, ms.ToArray().Length)
+                                                            bytSignature = dtSign.Rows(0).Item("SIG")
+                                                            If IsValidImage(bytSignature) Then
+                                                                Dim imageUrl As String = "data:image/png;base64," & Convert.ToBase64String(bytSignature)
                                                                 strDSPrepared.AppendLine(" <span style='" & ptfld.ItemStyle & "' ><img src='" & imageUrl & "' alt=''/></span>")
 
                                                             End If
@@ -1413,84 +1411,84 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                 End If
                 If OldDischformats Or NewDischformats Then
-                    Dim sc As String = ""
+                    Dim strMConsultantDoctor As String = ""
 
-                    t23 = t23.Replace("[HospName]", strHospName.ToString())
-                    t23 = t23.Replace("[HospAdr1]", strHospadr1.ToString())
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospName]", strHospName)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospAdr1]", strHospadr1)
 
-                    t23 = t23.Replace("[HospAdr2]", strHospadr2.ToString())
-                    t23 = t23.Replace("[HospAdr3]", strHospadr3.ToString())
-                    t23 = t23.Replace("[HospAdr4]", strHospadr4.ToString())
-                    t23 = t23.Replace("[HospPhone]", strHospadrPh.ToString())
-                    t23 = t23.Replace("[HospEmail]", strHospadrMl.ToString())
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospAdr2]", strHospadr2)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospAdr3]", strHospadr3)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospAdr4]", strHospadr4)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospPhone]", strHospadrPh)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[HospEmail]", strHospadrMl)
 
-                    t23 = t23.Replace("[RptHeader]", strReportHeader)
-                    t23 = t23.Replace("[DepartmentName]", strDepartment)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[RptHeader]", strReportHeader)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[DepartmentName]", strDepartment)
                     Dim strPatInfo As String
                     strPatInfo = PateintDetails("N")
                     If strPatInfo <> "" Then
                         Dim strArr As String() = Split(strPatInfo, "~")
-                        t23 = t23.Replace("[PatID]", HttpUtility.HtmlEncode(strPt_No.ToString()))
-                        t23 = t23.Replace("[PatGenAge]", strArr(0).ToString())
-                        t23 = t23.Replace("[PatName]", strArr(1).ToString())
-                        t23 = t23.Replace("[PatPhone]", strArr(2).ToString())
-                        t23 = t23.Replace("[PatAddr1]", strArr(3).ToString())
-                        t23 = t23.Replace("[AdmDate]", strArr(4).ToString())
-                        t23 = t23.Replace("[PatAddr2]", strArr(5).ToString())
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatID]", HttpUtility.HtmlEncode(strPt_No))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatGenAge]", strArr(0))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatName]", strArr(1))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatPhone]", strArr(2))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatAddr1]", strArr(3))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[AdmDate]", strArr(4))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatAddr2]", strArr(5))
                         If MortalityReport = True Then
-                            t23 = t23.Replace("[CaptionDisDate]", "Death Date")
+                            strHtmlTemplate = strHtmlTemplate.Replace("[CaptionDisDate]", "Death Date")
                             If Request.Item("DateOnly") = "Y" Then
-                                t23 = t23.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy"))
+                                strHtmlTemplate = strHtmlTemplate.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy"))
                             Else
-                                t23 = t23.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy hh:mm:ss tt"))
+                                strHtmlTemplate = strHtmlTemplate.Replace("[DisDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("DEATHREGDATE"), "dd/MM/yyyy hh:mm:ss tt"))
                             End If
 
                         Else
-                            t23 = t23.Replace("[CaptionDisDate]", "Date of Discharge")
-                            t23 = t23.Replace("[DisDate]", strArr(6).ToString())
+                            strHtmlTemplate = strHtmlTemplate.Replace("[CaptionDisDate]", "Date of Discharge")
+                            strHtmlTemplate = strHtmlTemplate.Replace("[DisDate]", strArr(6))
                         End If
 
-                        t23 = t23.Replace("[Patmob]", strArr(7).ToString())
-                        t23 = t23.Replace("[WardBed]", strArr(8).ToString())
-                        t23 = t23.Replace("[Consultant]", strArr(9).ToString())
-                        t23 = t23.Replace("[IpNo]", HttpUtility.HtmlEncode(strIpNo))
-                        t23 = t23.Replace("[SurgDate]", strArr(10).ToString())
-                        t23 = t23.Replace("[ConsultantQual]", strArr(11).ToString())
+                        strHtmlTemplate = strHtmlTemplate.Replace("[Patmob]", strArr(7))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[WardBed]", strArr(8))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[Consultant]", strArr(9))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[IpNo]", HttpUtility.HtmlEncode(strIpNo))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[SurgDate]", strArr(10))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[ConsultantQual]", strArr(11))
                     End If
-                    t23 = t23.Replace("[MConsultantDoctor]", "Dr. " & sc.ToString())
+                    strHtmlTemplate = strHtmlTemplate.Replace("[MConsultantDoctor]", "Dr. " & strMConsultantDoctor)
 
-                    t23 = t23.Replace("[RDate]", objGenFun.GetDateString(Date.Now, "dd/MM/yyyy"))
+                    strHtmlTemplate = strHtmlTemplate.Replace("[RDate]", objGenFun.GetDateString(Date.Now, "dd/MM/yyyy"))
 
-                    t23 = t23.Replace("[Place]", strHospadr2.ToString())
-                    t23 = t23.Replace("[DisDetails]", strDepartmentDischarge.ToString())
-                    t23 = t23.Replace("[DisApproval]", strDSPrepared.ToString())
+                    strHtmlTemplate = strHtmlTemplate.Replace("[Place]", strHospadr2)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[DisDetails]", strDepartmentDischarge.ToString())
+                    strHtmlTemplate = strHtmlTemplate.Replace("[DisApproval]", strDSPrepared.ToString())
 
-                    t23 = t23.Replace("[DivDocPanel]", strDoctorHTML.ToString())
+                    strHtmlTemplate = strHtmlTemplate.Replace("[DivDocPanel]", strDoctorHTML.ToString())
 
                     If objDrSettings.DirectOPDNumber <> "" Then
-                        t23 = t23.Replace("[OPDNumber]", objDrSettings.DirectOPDNumber)
+                        strHtmlTemplate = strHtmlTemplate.Replace("[OPDNumber]", objDrSettings.DirectOPDNumber)
                     Else
-                        t23 = t23.Replace("[OPDNumber]", "")
+                        strHtmlTemplate = strHtmlTemplate.Replace("[OPDNumber]", "")
                     End If
 
                     If Not IsDBNull(oDsIP.Rows(0).Item("APRVD_DATE")) Then
-                        t23 = t23.Replace("[ApprovedDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("APRVD_DATE"), "dd/MM/yyyy hh:mm:ss tt"))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[ApprovedDate]", objGenFun.GetDateString(oDsIP.Rows(0).Item("APRVD_DATE"), "dd/MM/yyyy hh:mm:ss tt"))
                     Else
-                        t23 = t23.Replace("[ApprovedDate]", "")
+                        strHtmlTemplate = strHtmlTemplate.Replace("[ApprovedDate]", "")
 
                     End If
                     Dim prntcnt As Integer
                     prntcnt = objDS.GetdischargePrintCount(strDsSlNo)
                     If prntcnt > 1 Then
                         If Not OriginalDisSummaryPrint Then
-                            t23 = t23.Replace("[DuplicatePrint]", "(Duplicate)")
+                            strHtmlTemplate = strHtmlTemplate.Replace("[DuplicatePrint]", "(Duplicate)")
                         Else
-                            t23 = t23.Replace("[DuplicatePrint]", "")
+                            strHtmlTemplate = strHtmlTemplate.Replace("[DuplicatePrint]", "")
                         End If
                     Else
-                        t23 = t23.Replace("[DuplicatePrint]", "")
+                        strHtmlTemplate = strHtmlTemplate.Replace("[DuplicatePrint]", "")
                     End If
-                    DivDischarge.InnerHtml = t23
+                    DivDischarge.InnerHtml = strHtmlTemplate
                     RunScript("$('.DashContent').hide();", True)
 
 
@@ -1508,7 +1506,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         If objDS.UpdatedischargePrintCopy(strDsSlNo, prntcnt) = True Then
                         End If
                         Dim objPdfGenerator As New PDFGenerator
-                        objPdfGenerator.SourceHtmlString = t23
+                        objPdfGenerator.SourceHtmlString = strHtmlTemplate
 
                         Dim FileName As String = "DischargeSummary.pdf"
                         objPdfGenerator.GenerateAndDownloadPdf(FileName, False, False)
@@ -1554,37 +1552,37 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                             End If
                         End If
                         If Request.Item("MLC") = "Y" Then
-                            dthealth = objDisch.GetEmergencyDepartmentContactNo(strDoCode)
-                            If dthealth.Rows.Count > 0 Then
-                                If Not IsDBNull(dthealth.Rows(0).Item("EMERGENCY")) Then
+                            dtEmergencyContact = objDisch.GetEmergencyDepartmentContactNo(strDoCode)
+                            If dtEmergencyContact.Rows.Count > 0 Then
+                                If Not IsDBNull(dtEmergencyContact.Rows(0).Item("EMERGENCY")) Then
                                     strDSPrepared.AppendLine("<div id='DivDSFooter' style='margin-top: 46px;margin-bottom: 20px;height:50px;text-align: center;font-weight: bold;display: inline-block;width:100%;border-top: 1px solid rgb(14, 152, 218);'>")
-                                    strDSPrepared.AppendLine("<span style='display: inline-block;margin-top: 10px;'>In case of emergency please contact to : " & dthealth.Rows(0).Item("EMERGENCY") & "</span>")
-                                    If Not IsDBNull(dthealth.Rows(0).Item("DEPARTMENTPHONE")) Then
-                                        strDSPrepared.AppendLine("<span style='display: inline-block;margin-top: 10px;'> , Department phone : " & dthealth.Rows(0).Item("DEPARTMENTPHONE") & "</span>")
+                                    strDSPrepared.AppendLine("<span style='display: inline-block;margin-top: 10px;'>In case of emergency please contact to : " & dtEmergencyContact.Rows(0).Item("EMERGENCY") & "</span>")
+                                    If Not IsDBNull(dtEmergencyContact.Rows(0).Item("DEPARTMENTPHONE")) Then
+                                        strDSPrepared.AppendLine("<span style='display: inline-block;margin-top: 10px;'> , Department phone : " & dtEmergencyContact.Rows(0).Item("DEPARTMENTPHONE") & "</span>")
                                     End If
                                     strDSPrepared.AppendLine("</div>")
                                 End If
                             End If
-                        ElseIf MultiDocType = "N" Then
-                            dthealth = objDisch.GetEmergencyContactNo()
+                        ElseIf strEntryMode = "N" Then
+                            dtEmergencyContact = objDisch.GetEmergencyContactNo()
 
-                            If dthealth.Rows.Count > 0 Then
+                            If dtEmergencyContact.Rows.Count > 0 Then
 
-                                If Not IsDBNull(dthealth.Rows(0).Item("cpc_dsfootertext")) Then
+                                If Not IsDBNull(dtEmergencyContact.Rows(0).Item("cpc_dsfootertext")) Then
                                     strDSPrepared.AppendLine("<div id='DivDSFooter' style='margin-top: 46px;margin-bottom: 20px;height:50px;text-align: center;font-weight: bold;display: inline-block;width:100%;border-top: 1px solid rgb(14, 152, 218);'>")
 
-                                    strDSPrepared.AppendLine("<span style='margin-top: 10px;white-space: pre-wrap;'> " & dthealth.Rows(0).Item("cpc_dsfootertext") & "</span>")
+                                    strDSPrepared.AppendLine("<span style='margin-top: 10px;white-space: pre-wrap;'> " & dtEmergencyContact.Rows(0).Item("cpc_dsfootertext") & "</span>")
                                     strDSPrepared.AppendLine("</div>")
                                     strDSPrepared.AppendLine("<label  id='lblFoothide' >Hide Footer</label>")
                                 End If
                             End If
                         Else
-                            dthealth = objDisch.GetEmergencyContactNo()
+                            dtEmergencyContact = objDisch.GetEmergencyContactNo()
 
-                            If dthealth.Rows.Count > 0 Then
-                                If Not IsDBNull(dthealth.Rows(0).Item("EMERGENCY_PHNO")) Then
+                            If dtEmergencyContact.Rows.Count > 0 Then
+                                If Not IsDBNull(dtEmergencyContact.Rows(0).Item("EMERGENCY_PHNO")) Then
                                     strDSPrepared.AppendLine("<div id='DivDSFooter' style='margin-top: 46px;margin-bottom: 20px;height:50px;text-align: center;font-weight: bold;display: inline-block;width:100%;border-top: 1px solid rgb(14, 152, 218);'>")
-                                    strDSPrepared.AppendLine("<span style='display: inline-block;margin-top: 10px;'>For Emergency Please Contact : " & dthealth.Rows(0).Item("EMERGENCY_PHNO") & "</span>")
+                                    strDSPrepared.AppendLine("<span style='display: inline-block;margin-top: 10px;'>For Emergency Please Contact : " & dtEmergencyContact.Rows(0).Item("EMERGENCY_PHNO") & "</span>")
                                     strDSPrepared.AppendLine("</div>")
                                 End If
                             End If
