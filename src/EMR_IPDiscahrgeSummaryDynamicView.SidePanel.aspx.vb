@@ -18,33 +18,23 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
         Dim dscontent As New StringBuilder
         Dim dscontentApproved As New StringBuilder
-        Dim DeptName As String = ""
-        Dim dtDsdetails As New DataTable
-        Dim objdrbll As New DoctorBLL
+        Dim strDoctorPanelHtml As String = ""
         Dim dtIpmedpresc As New DataTable
         Dim dtdiagnosis As New DataTable
         Dim dtallergies As New DataTable
         Dim dtsurgeryDetailed As New DataTable
         Dim dtsurgery As New DataTable
-        Dim dttestresultIP As New DataTable
-        Dim dttestradiologyIP As New DataTable
         Dim multidoseOption As Boolean = False
 
-        Dim procedurename As String = ""
-        Dim DocSecond As Boolean = False
-        Dim preDept As String = ""
-        Dim Pastpatientanddate As Boolean = False
+        Dim PrescriptionShown As Boolean = False
+        Dim isDeathSummary As Boolean = False
 
 
-        Dim doccode As String = ""
-        Dim preDoc As String = ""
-        Dim preSpec As String = ""
 
-        Dim leftstring As String = ""
-        Dim rightstring As String = ""
+        Dim strAsstDocBold As String = ""
+        Dim strMainDocQualBold As String = ""
 
-        Dim designstring As String = ""
-        Dim HeadDepartment As String = ""
+        Dim ReviewPeriodType As String = ""
 
 
         Dim objCriteria As New Criteria
@@ -55,7 +45,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Dim dtnewDsheading As New DataTable
 
         Dim objdisbll As New IPDischargeBLL
-        Dim dtdsDocs As New DataTable
 
 
         Dim objSettings As New SettingsBLL
@@ -65,20 +54,15 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Dim dtspclznDr As New DataTable
 
 
-        Dim headername As String = ""
         Dim load As Integer = 0
         Dim load2 As Integer = 0
-        Dim preHDoc As String = ""
         Dim preHDoc2 As String = ""
 
-        Dim docName As String = ""
 
-        Dim testval As String = ""
 
         Dim itcount As Integer = 0
-        Dim Leftdr As String = ""
+        Dim strSpcDesc As String = ""
 
-        Dim TestProf As Integer = 0
         dscontent.Append("")
 
         Try
@@ -128,14 +112,14 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
             End If
 
-            Dim dtacessDtl As New DataTable
+            Dim dtUnitDetails As New DataTable
             Dim drrow As Data.DataRow()
-            dtacessDtl = objDSBLL.GetUnitDetails(Request("DoCode"))
-            Dim accesStatus As String = ""
-            If dtacessDtl.Rows.Count > 0 Then
-                drrow = dtacessDtl.Select("DO_CODE='" + Request("DoCode") + "'")
+            dtUnitDetails = objDSBLL.GetUnitDetails(Request("DoCode"))
+            Dim strUnitDesc As String = ""
+            If dtUnitDetails.Rows.Count > 0 Then
+                drrow = dtUnitDetails.Select("DO_CODE='" + Request("DoCode") + "'")
                 For Each dr As Data.DataRow In drrow
-                    accesStatus = "- " & dr("UTC_DESC")
+                    strUnitDesc = "- " & dr("UTC_DESC")
                 Next
             End If
             If Val(Request("DsSlno")) <> 0 Then
@@ -189,7 +173,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 dtDoctors = objdoctorAdd.RetrieveAsDt(objCriteria, "")
 
                 If dtdischargepatient.Rows(0)("DEATHREGDATE").ToString <> "" Then
-                    Pastpatientanddate = 1
+                    isDeathSummary = True
                 End If
 
                 dscontent.AppendLine("<div id='DivDischargeSub' Style='height: 96%;width=100%;padding:4px'>")
@@ -217,21 +201,21 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                 dscontent.AppendLine("<table width='100%' border='0' class='HeadStyle LeftPanelPt' cellspacing='0' cellpadding='1'> <tbody>")
                 dscontent.AppendLine("<tr >")
-                If Pastpatientanddate Then
+                If isDeathSummary Then
                     dscontent.AppendLine("<th style='text-align:center;font-size: medium;' colspan='6'>DEATH SUMMARY</th>")
                     dscontent.AppendLine("<table class='TableData  LeftPanelPt'  id='TblDisSummary'  width='100%' >")
                     If Not dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString = "" Then
 
                         dscontent.AppendLine("<tr style='height:25px'>")
-                        dscontent.AppendLine("<th class='depthead' colspan='6' style='text-align:center'>" & dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString & " " + accesStatus + "</th>")
+                        dscontent.AppendLine("<th class='depthead' colspan='6' style='text-align:center'>" & dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString & " " + strUnitDesc + "</th>")
                         dscontent.AppendLine("</tr>")
                     Else
 
                         dscontent.AppendLine("<tr style='height:25px'>")
                         If Request("SidePanel") = "Y" Then
-                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString.ToUpper & " " + accesStatus + "</th>")
+                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString.ToUpper & " " + strUnitDesc + "</th>")
                         Else
-                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString & " " + accesStatus + "</th>")
+                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString & " " + strUnitDesc + "</th>")
                         End If
 
                         dscontent.AppendLine("</tr>")
@@ -243,15 +227,15 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     If Not dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString = "" Then
 
                         dscontent.AppendLine("<tr style='height:25px'>")
-                        dscontent.AppendLine("<th class='depthead' colspan='6' style='text-align:center'>" & dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString & " " + accesStatus + "</th>")
+                        dscontent.AppendLine("<th class='depthead' colspan='6' style='text-align:center'>" & dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString & " " + strUnitDesc + "</th>")
                         dscontent.AppendLine("</tr>")
                     Else
 
                         dscontent.AppendLine("<tr style='height:25px'>")
                         If Request("SidePanel") = "Y" Then
-                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString.ToUpper & " " + accesStatus + "</th>")
+                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString.ToUpper & " " + strUnitDesc + "</th>")
                         Else
-                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString & " " + accesStatus + "</th>")
+                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString & " " + strUnitDesc + "</th>")
                         End If
 
                         dscontent.AppendLine("</tr>")
@@ -259,7 +243,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     dscontent.AppendLine("</table>")
                 Else
 
-                    Dim dtceil As New DataTable
 
                     dscontent.AppendLine("<div style='margin-top:10px;'></div>")
                     dscontent.AppendLine("<th style='text-align:center;font-size: medium;background-color: rgb(39, 147, 246);' colspan='6'>DISCHARGE SUMMARY</th>")
@@ -267,15 +250,15 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     If Not dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString = "" Then
 
                         dscontent.AppendLine("<tr style='height:25px'>")
-                        dscontent.AppendLine("<th class='depthead' colspan='6' style='text-align:center'>" & dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString & " " + accesStatus + "</th>")
+                        dscontent.AppendLine("<th class='depthead' colspan='6' style='text-align:center'>" & dtDoctors.Rows(0)("dpc_HeadDisSummprint").ToString & " " + strUnitDesc + "</th>")
                         dscontent.AppendLine("</tr>")
                     Else
 
                         dscontent.AppendLine("<tr style='height:25px'>")
                         If Request("SidePanel") = "Y" Then
-                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString.ToUpper & " " + accesStatus + "</th>")
+                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString.ToUpper & " " + strUnitDesc + "</th>")
                         Else
-                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString & " " + accesStatus + "</th>")
+                            dscontent.AppendLine(" <th class='depthead' colspan='6'>DEPARTMENT OF " & dtDoctors.Rows(0)("DPC_DESC").ToString & " " + strUnitDesc + "</th>")
                         End If
 
                         dscontent.AppendLine("</tr>")
@@ -290,11 +273,11 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                     End If
                     If Request("SidePanel") = "Y" Then
-                        leftstring = "<b>"
-                        rightstring = ""
+                        strAsstDocBold = "<b>"
+                        strMainDocQualBold = ""
                     Else
-                        leftstring = ""
-                        rightstring = "<b>"
+                        strAsstDocBold = ""
+                        strMainDocQualBold = "<b>"
                     End If
                     If Request("NewCall") = "Y" Then
                         dtspclznDr = objips.LoadDepartmentDoctorsList(Val(dtdischargepatient.Rows(0)("Ds_slno").ToString), Request("IpNo"), "N")
@@ -322,7 +305,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                             If preHDoc2 <> dr("MainDoc_Name") Then
                                 load = 0
                                 For Each dr1 As Data.DataRow In dtspclznDr.Select("leftright='LEFT' and MainDoc_Name='" & dr("MainDoc_Name").ToString.Replace("'", "''") & "'")
-                                    Leftdr = dr1("Spc_desc").ToString
+                                    strSpcDesc = dr1("Spc_desc").ToString
                                     If dr("MainDoc_Name") = dr1("ASSTDOC_NAME") Then
                                         dscontent.AppendLine("<tr style='height:20px'>")
                                         dscontent.AppendLine("<th style='width:30%;text-align:left;'><u>" & dr1("Spc_desc") & " </u></th>")
@@ -331,9 +314,9 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                                             dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'><b>Dr. " & dr("MainDoc_Name") & " </b></td></tr>")
                                             If Request("NewCall") = "Y" Then
-                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & rightstring & "" & dr("DOC_QUAL") & " </td></tr>")
+                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & dr("DOC_QUAL") & " </td></tr>")
                                             Else
-                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & rightstring & "" & dr("MAINDOC_QUAL") & " </td></tr>")
+                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & dr("MAINDOC_QUAL") & " </td></tr>")
                                             End If
                                         Else
                                             If Request("NewCall") = "Y" Then
@@ -353,17 +336,17 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 Next
                                 If load = 0 And Request("NewCall") = "Y" Then
                                     dscontent.AppendLine("<tr style='height:20px'>")
-                                    dscontent.AppendLine("<th style='width:30%;text-align:left;'><u>" & Leftdr & " </u></th>")
+                                    dscontent.AppendLine("<th style='width:30%;text-align:left;'><u>" & strSpcDesc & " </u></th>")
                                     dscontent.AppendLine("</tr>")
                                 End If
                             End If
                             If dr("ASSTDOC_NAME") <> dr("MainDoc_Name") Then
                                 dscontent.AppendLine("<tr style='height:20px'>")
                                 If hospitalsettings.DrQualificationNewline = "Y" Then
-                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & leftstring & "" & "Dr. " & dr("ASSTDOC_NAME") & " </td></tr>")
+                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "" & "Dr. " & dr("ASSTDOC_NAME") & " </td></tr>")
                                     dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & dr("Doc_Qual") & " </td>")
                                 Else
-                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & leftstring & "" & "Dr. " & dr("ASSTDOC_NAME") & " " & dr("Doc_Qual") & " </td>")
+                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "" & "Dr. " & dr("ASSTDOC_NAME") & " " & dr("Doc_Qual") & " </td>")
 
                                 End If
                                 dscontent.AppendLine("</tr>")
@@ -393,7 +376,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                             If preHDoc2 <> dr("MainDoc_Name") Then
                                 load2 = 0
                                 For Each dr1 As Data.DataRow In dtspclznDr.Select("leftright='RIGHT' and MainDoc_Name='" & dr("MainDoc_Name").ToString.Replace("'", "''") & "'")
-                                    Leftdr = dr1("Spc_desc").ToString
+                                    strSpcDesc = dr1("Spc_desc").ToString
                                     If dr("MainDoc_Name") = dr1("ASSTDOC_NAME") Then
                                         dscontent.AppendLine("<tr style='height:20px'>")
                                         dscontent.AppendLine("<th style='width:30%;text-align:left;'><u>" & dr1("Spc_desc") & " </u></th>")
@@ -401,9 +384,9 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                         If hospitalsettings.DrQualificationNewline = "Y" Then
                                             dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'><b>Dr. " & dr("MainDoc_Name") & "  </b></td></tr>")
                                             If Request("NewCall") = "Y" Then
-                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & rightstring & "" & dr("DOC_QUAL") & " </td></tr>")
+                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & dr("DOC_QUAL") & " </td></tr>")
                                             Else
-                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & rightstring & "" & dr("MAINDOC_QUAL") & " </td></tr>")
+                                                dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & strMainDocQualBold & "" & dr("MAINDOC_QUAL") & " </td></tr>")
                                             End If
                                         Else
 
@@ -424,7 +407,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 Next
                                 If load2 = 0 And Request("NewCall") = "Y" Then
                                     dscontent.AppendLine("<tr style='height:20px'>")
-                                    dscontent.AppendLine("<th style='width:30%;text-align:left;'><u>" & Leftdr & " </u></th>")
+                                    dscontent.AppendLine("<th style='width:30%;text-align:left;'><u>" & strSpcDesc & " </u></th>")
                                     dscontent.AppendLine("</tr>")
                                 End If
                             End If
@@ -432,10 +415,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 dscontent.AppendLine("<tr style='height:20px'>")
 
                                 If hospitalsettings.DrQualificationNewline = "Y" Then
-                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & leftstring & "" & "Dr. " & dr("ASSTDOC_NAME") & " </td></tr>")
+                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "" & "Dr. " & dr("ASSTDOC_NAME") & " </td></tr>")
                                     dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & dr("Doc_Qual") & " </td>")
                                 Else
-                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & leftstring & "" & "Dr. " & dr("ASSTDOC_NAME") & " " & dr("Doc_Qual") & " </td>")
+                                    dscontent.AppendLine("<td style='width:30%;text-align:left;'>" & strAsstDocBold & "" & "Dr. " & dr("ASSTDOC_NAME") & " " & dr("Doc_Qual") & " </td>")
                                 End If
                                 dscontent.AppendLine("</tr>")
                                 dscontent.AppendLine("<tr><td style='width:30%;text-align:left;'>" & dr("DTC_DESC") & " </td></tr>")
@@ -450,10 +433,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         dscontent.AppendLine("</div>")
                         dscontent.AppendLine("</div>")
 
-                        DeptName = dscontent.ToString.Substring(startlen, dscontent.Length - startlen)
+                        strDoctorPanelHtml = dscontent.ToString.Substring(startlen, dscontent.Length - startlen)
 
                         If Request("SidePanel") = "Y" Then
-                            dscontent.Replace(DeptName, "")
+                            dscontent.Replace(strDoctorPanelHtml, "")
                         End If
                     Else
                         If Request("SidePanel") = "Y" Then
@@ -467,10 +450,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 dscontent.AppendLine("</tr>")
 
                 dscontent.AppendLine("</tbody></table>")
-                Dim Add As Boolean = False
+                Dim DesignationShown As Boolean = False
 
 
-                If dtacessDtl.Rows.Count > 0 Then
+                If dtUnitDetails.Rows.Count > 0 Then
                     dscontent.AppendLine("<table   id='TblDoctor' class='LeftPanel' width='100%' style='float: left' >")
 
 
@@ -478,13 +461,13 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     dscontent.AppendLine("</tr>")
 
                     '******* Department Unit Head *******
-                    For Each dr1 As Data.DataRow In dtacessDtl.Select("DUC_HEAD='Y'")
+                    For Each dr1 As Data.DataRow In dtUnitDetails.Select("DUC_HEAD='Y'")
                         dscontent.AppendLine("<tr style='height:20px'>")
 
-                        If Add = False Then
+                        If DesignationShown = False Then
 
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'><b>Unit Head</b></td>")
-                            Add = True
+                            DesignationShown = True
 
                         Else
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'></td>")
@@ -496,20 +479,20 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                         dscontent.AppendLine("</tr>")
                     Next
-                    Add = False
+                    DesignationShown = False
 
                     ' ******** Department Professors *********
-                    For Each dr1 As Data.DataRow In dtacessDtl.Select("DUC_DOCDESIGNATION='PR'")
+                    For Each dr1 As Data.DataRow In dtUnitDetails.Select("DUC_DOCDESIGNATION='PR'")
 
 
                         dscontent.AppendLine("<tr style='height:20px'>")
 
-                        If Add = False Then
+                        If DesignationShown = False Then
 
 
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'><b>Professor</b></td>")
 
-                            Add = True
+                            DesignationShown = True
 
                         Else
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'></td>")
@@ -522,17 +505,17 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                     Next
 
-                    Add = False
+                    DesignationShown = False
 
                     ' ******** Department Associate Professors ********
-                    For Each dr1 As Data.DataRow In dtacessDtl.Select("DUC_DOCDESIGNATION='AC'")
+                    For Each dr1 As Data.DataRow In dtUnitDetails.Select("DUC_DOCDESIGNATION='AC'")
 
                         dscontent.AppendLine("<tr style='height:20px'>")
-                        If Add = False Then
+                        If DesignationShown = False Then
 
 
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'><b>Associate Professor</b></td>")
-                            Add = True
+                            DesignationShown = True
 
                         Else
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'></td>")
@@ -545,19 +528,19 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                         dscontent.AppendLine("</tr>")
                     Next
-                    Add = False
+                    DesignationShown = False
 
 
                     ' ********Department Assistant Professors ********
-                    For Each dr1 As Data.DataRow In dtacessDtl.Select("DUC_DOCDESIGNATION='AS'")
+                    For Each dr1 As Data.DataRow In dtUnitDetails.Select("DUC_DOCDESIGNATION='AS'")
 
                         dscontent.AppendLine("<tr style='height:20px'>")
 
-                        If Add = False Then
+                        If DesignationShown = False Then
 
                             dscontent.AppendLine("<td style='width:10%;text-align:left;'><b>Assistant Professor</b></td>")
 
-                            Add = True
+                            DesignationShown = True
 
 
                         Else
@@ -570,7 +553,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                         dscontent.AppendLine("</tr>")
                     Next
-                    Add = False
+                    DesignationShown = False
 
                     ' hospital Senior Resident
                     If IsDBNull(dtdischargepatient.Rows(0)("SeniorResDrName")) = False Then
@@ -627,7 +610,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
 
 
-                Dim refDocName As String = ""
 
                 If Not IsDBNull(dtdischargepatient.Rows(0)("ref_do_code")) Then
                     Dim dtreff As New DataTable
@@ -647,7 +629,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     End If
 
                 End If
-                Dim dtSettings As New DataTable
 
                 dtnewDsheading = objDSBLL.GetDepartmentCode(Request("doCode"))
 
@@ -994,7 +975,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     If dtnewDsheading.Rows(i)("DTC_DESC").ToString.ToUpper = "ADVICE ON DISCHARGE" Then
                         If Val(dtdischargepatient.Rows(0)("ds_slno").ToString) > 0 Then
 
-                            dtIpmedpresc = objips.LoadDischargePrescription(Val(Val(dtdischargepatient.Rows(0)("ds_slno").ToString)))
+                            dtIpmedpresc = objips.LoadDischargePrescription(Val(dtdischargepatient.Rows(0)("ds_slno").ToString))
                         End If
                         itcount = 0
                         If dtIpmedpresc.Rows.Count > 0 Then
@@ -1066,12 +1047,12 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("dsn_Number")) = True OrElse dr1("dsn_Number") = 0, "", dr1("dsn_Number")) & "</td>")
                                 dscontent.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr1("Remarks").ToString) & "</td>")
                                 dscontent.AppendLine("</tr>")
-                                DocSecond = True
+                                PrescriptionShown = True
                             Next
                             dscontent.AppendLine("</Table>")
                         End If
                         If dtdischargepatient.Rows(0)("Dsc_advice").ToString.Trim <> "" Then
-                            If DocSecond = False Then
+                            If PrescriptionShown = False Then
                                 dscontent.AppendLine("<p Class='DisHead' colspan='5'>" & dtnewDsheading.Rows(i)("DTC_DISPLAYDESCRPT") & "</p>")
 
                             End If
@@ -1095,17 +1076,17 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 If dtdischargepatient.Rows(0)("DSN_REVIEWTYPE").ToString = 0 Then
 
 
-                                    designstring = "Days"
+                                    ReviewPeriodType = "Days"
                                 ElseIf dtdischargepatient.Rows(0)("DSN_REVIEWTYPE").ToString = 1 Then
-                                    designstring = "Weeks"
+                                    ReviewPeriodType = "Weeks"
                                 Else
 
-                                    designstring = "Months"
+                                    ReviewPeriodType = "Months"
                                 End If
                             End If
-                            If designstring <> "" Then
+                            If ReviewPeriodType <> "" Then
 
-                                ReviewDetail = dtnewDsheading.Rows(i)("DTC_DISPLAYDESCRPT") & " after " & dtdischargepatient.Rows(0)("DSN_REVIEWDAYS").ToString & " " & designstring
+                                ReviewDetail = dtnewDsheading.Rows(i)("DTC_DISPLAYDESCRPT") & " after " & dtdischargepatient.Rows(0)("DSN_REVIEWDAYS").ToString & " " & ReviewPeriodType
                             End If
                             dscontent.AppendLine("<p style='text-align:left;'>" & ReviewDetail & " </p>")
                         End If
@@ -1116,13 +1097,13 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     '*******************Discharge Summary Diet Starts**********************
                     If dtnewDsheading.Rows(i)("DTC_DESC").ToString.ToUpper = "DIET" Then
                         Dim dietvalue As String = ""
-                        Dim diabetic As Integer = Val(dtdischargepatient.Rows(0)("DSN_DIABETIC").ToString)
+                        Dim DietType As Integer = Val(dtdischargepatient.Rows(0)("DSN_DIABETIC").ToString)
 
-                        If diabetic = 0 Then
+                        If DietType = 0 Then
                             dietvalue = "Normal Diet,"
-                        ElseIf diabetic = 1 Then
+                        ElseIf DietType = 1 Then
                             dietvalue = "Diabetic Diet,"
-                        ElseIf diabetic = 2 Then
+                        ElseIf DietType = 2 Then
                             dietvalue = "CRF Diet,"
                         End If
                         If IsDBNull(dtdischargepatient.Rows(0)("DSN_K")) = False Then
@@ -1178,12 +1159,12 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     '*******************Discharge Summary Other Investigations Ends**********************
                     ' New Fields 
                     If dtnewDsheading.Rows(i)("DTC_NEW") = "Y" Then
-                        Dim newdbname As String = ""
-                        newdbname = dtnewDsheading.Rows(i)("DTC_DBCOLUMNNAME")
-                        newdbname = newdbname.ToUpper
-                        If dtdischargepatient.Rows(0)(newdbname).ToString.Trim <> "" Then
+                        Dim DtcColumnName As String = ""
+                        DtcColumnName = dtnewDsheading.Rows(i)("DTC_DBCOLUMNNAME")
+                        DtcColumnName = DtcColumnName.ToUpper
+                        If dtdischargepatient.Rows(0)(DtcColumnName).ToString.Trim <> "" Then
                             dscontent.AppendLine("<p Class='DisHead''>" & dtnewDsheading.Rows(i)("DTC_DISPLAYDESCRPT") & "</p>")
-                            dscontent.AppendLine("<p style='text-align:justify;white-space: pre-wrap;word-break: break-word;'>" + Server.HtmlEncode(dtdischargepatient.Rows(0)(newdbname).ToString) + " </p>")
+                            dscontent.AppendLine("<p style='text-align:justify;white-space: pre-wrap;word-break: break-word;'>" + Server.HtmlEncode(dtdischargepatient.Rows(0)(DtcColumnName).ToString) + " </p>")
                         End If
 
                     End If
@@ -1193,7 +1174,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                 '*****************************Death Details Start***************************'
 
-                If Pastpatientanddate = True Then
+                If isDeathSummary = True Then
 
                     Dim objDeath As New DeathDetailsBLL
                     Dim dtDeath As New DataTable
@@ -1493,7 +1474,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     End If
                 End If
                 dscontent.AppendLine("</div>") '*** Discharge summary Main div END
-                DivDischarge.InnerHtml = DeptName.ToString() + dscontent.ToString()
+                DivDischarge.InnerHtml = strDoctorPanelHtml + dscontent.ToString()
                 DivApproved.InnerHtml = dscontentApproved.ToString()
             End If
 
