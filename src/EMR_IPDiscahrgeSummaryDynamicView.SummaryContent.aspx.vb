@@ -12,12 +12,12 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
         Dim dtdiagose As New DataTable
         Dim objDIscahrgeBLL As New IPDischargeBLL
         Dim RowCount As Integer
-        Dim Frequencytype As String
-        Dim dtPrevDs As New DataTable
-        Dim dtTemp As New DataTable
+        Dim ReviewPeriodType As String
+        Dim dtAllergies As New DataTable
+        Dim dtMultiDose As New DataTable
         Dim newnotes As Boolean = False
         Dim dtNewNotes As New DataTable
-        Dim dtPresent As New DataTable
+        Dim dtPrescription As New DataTable
         Dim dtSurg As New DataTable
         Dim dsBLL As New DischargeSummaryBLL
         Dim ClinicalBLL As New ClinicalSummaryBLL
@@ -26,8 +26,8 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
         Dim DeathType As String = ""
         Dim ReviewDesc As String = ""
         Dim HasPrescription As Boolean = False
-        Dim Cal As String
-        Dim CalType As Integer
+        Dim DietDesc As String
+        Dim DietType As Integer
         Try
             For ij = 0 To _dtTemplate.Rows.Count - 1
                 If _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "DIAGNOSIS" Then
@@ -62,7 +62,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 If _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "DEATH DETAILS" And DeathFlag Then
                     Dim DeathBLL As New DeathDetailsBLL
                     Dim dtDeath As New DataTable
-                    Dim DrDeath As PrintField
+                    Dim DeathField As PrintField
 
                     dtDeath = DeathBLL.GetDeathDetail(_dt.Rows(0)("pt_no").ToString(), IpNo)
 
@@ -71,40 +71,40 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                         DeathType = dtDeath.Rows(0)("DRC_TYPE").ToString()
                         If Not pDeathTable Is Nothing AndAlso pDeathTable.Fields.Count > 0 Then
                             htmlstr.AppendLine("<table border='0' id='TblDeathDet'  width='100%'>")
-                            For Each DrDeath In pDeathTable.Fields
-                                If DrDeath.Visible Then
-                                    Select Case DrDeath.Id
+                            For Each DeathField In pDeathTable.Fields
+                                If DeathField.Visible Then
+                                    Select Case DeathField.Id
                                         Case "Caption"
                                             htmlstr.AppendLine("<tr style='height:20px'>")
-                                            htmlstr.AppendLine("<th Class='DisHead' >" & DrDeath.Title & "</th>")
+                                            htmlstr.AppendLine("<th Class='DisHead' >" & DeathField.Title & "</th>")
                                             htmlstr.AppendLine("<th ></th>")
                                             htmlstr.AppendLine("</tr>")
                                         Case "ImmdCause"
                                             If Not IsDBNull(dtDeath.Rows(0)("DRC_TYPE")) Then
                                                 htmlstr.AppendLine("<tr style='height:20px'>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.HeaderStyle & "'>" & DrDeath.Title & "</td>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.ItemStyle & "'>:" & dtDeath.Rows(0)("DRC_TYPE").ToString.Replace(vbLf, "<br/>") & " </td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.HeaderStyle & "'>" & DeathField.Title & "</td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.ItemStyle & "'>:" & dtDeath.Rows(0)("DRC_TYPE").ToString.Replace(vbLf, "<br/>") & " </td>")
                                                 htmlstr.AppendLine("</tr>")
                                             End If
                                         Case "AntecedentCause"
                                             If Not IsDBNull(dtDeath.Rows(0)("DRC_Antecedent_cause")) Then
                                                 htmlstr.AppendLine("<tr style='height:20px'>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.HeaderStyle & "'>" & DrDeath.Title & "</td>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.ItemStyle & "'>:" & dtDeath.Rows(0)("DRC_Antecedent_cause").ToString.Replace(vbLf, "<br/>") & " </td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.HeaderStyle & "'>" & DeathField.Title & "</td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.ItemStyle & "'>:" & dtDeath.Rows(0)("DRC_Antecedent_cause").ToString.Replace(vbLf, "<br/>") & " </td>")
                                                 htmlstr.AppendLine("</tr>")
                                             End If
                                         Case "UnderLineCause"
                                             If Not IsDBNull(dtDeath.Rows(0)("DRC_Underlying_cause")) Then
                                                 htmlstr.AppendLine("<tr style='height:20px'>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.HeaderStyle & "'>" & DrDeath.Title & "</td>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.ItemStyle & "'>:" & dtDeath.Rows(0)("DRC_Underlying_cause").ToString.Replace(vbLf, "<br/>") & " </td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.HeaderStyle & "'>" & DeathField.Title & "</td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.ItemStyle & "'>:" & dtDeath.Rows(0)("DRC_Underlying_cause").ToString.Replace(vbLf, "<br/>") & " </td>")
                                                 htmlstr.AppendLine("</tr>")
                                             End If
                                         Case "DecBy"
                                             If Not IsDBNull(dtDeath.Rows(0)("docName")) Then
                                                 htmlstr.AppendLine("<tr style='height:20px'>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.HeaderStyle & "'>" & DrDeath.Title & "</td>")
-                                                htmlstr.AppendLine("<td style='" & DrDeath.ItemStyle & "'>:" & dtDeath.Rows(0)("docName").ToString & " </td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.HeaderStyle & "'>" & DeathField.Title & "</td>")
+                                                htmlstr.AppendLine("<td style='" & DeathField.ItemStyle & "'>:" & dtDeath.Rows(0)("docName").ToString & " </td>")
                                                 htmlstr.AppendLine("</tr>")
                                             End If
                                     End Select
@@ -155,10 +155,10 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
                 If _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "ALLERGIES" Then
                     If _dt.Rows(0)("pt_no").ToString.Trim <> "" Then
-                        dtPrevDs = objDIscahrgeBLL.LoadDischargeAllergies(_dt.Rows(0)("pt_no").ToString())
+                        dtAllergies = objDIscahrgeBLL.LoadDischargeAllergies(_dt.Rows(0)("pt_no").ToString())
                     End If
-                    If dtPrevDs.Rows.Count > 0 Then
-                        If dtPrevDs.Rows.Count > 0 Then
+                    If dtAllergies.Rows.Count > 0 Then
+                        If dtAllergies.Rows.Count > 0 Then
                             htmlstr.AppendLine("<table class='TableData  TableDataHover LeftPanel' style='width:100%;'>")
                             htmlstr.AppendLine("<tr style='height:20px'>")
                             htmlstr.AppendLine("<th colspan='2' Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</th>")
@@ -169,7 +169,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                             htmlstr.AppendLine("</tr>")
                         End If
                         RowCount = 0
-                        For Each dr As DataRow In dtPrevDs.Rows
+                        For Each dr As DataRow In dtAllergies.Rows
                             RowCount = RowCount + 1
                             htmlstr.AppendLine("<tr>")
                             htmlstr.AppendLine("<td class='TableData'>" & RowCount & "</td>")
@@ -444,18 +444,18 @@ SaveToHtml:
                             htmlstr.AppendLine("<th Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</th>")
                             htmlstr.AppendLine("</tr>")
                         End If
-                        Dim PreSurgeon As String = ""
-                        Dim Surgeon As String = ""
+                        Dim PrevOtNoteCode As String = ""
+                        Dim Specialities As String = ""
                         For Each dr As DataRow In dtSurg.Rows
                             RowCount = RowCount + 1
-                            Surgeon = ""
-                            If PreSurgeon <> dr("OTNOTE_CODE").ToString() Then
-                                Dim dt As DataRow
-                                For Each dt In dtSurg.Select("OTNOTE_CODE=" & dr("OTNOTE_CODE") & "", "")
-                                    If Surgeon <> "" Then
-                                        Surgeon = Surgeon & ", "
+                            Specialities = ""
+                            If PrevOtNoteCode <> dr("OTNOTE_CODE").ToString() Then
+                                Dim drSpeciality As DataRow
+                                For Each drSpeciality In dtSurg.Select("OTNOTE_CODE=" & dr("OTNOTE_CODE") & "", "")
+                                    If Specialities <> "" Then
+                                        Specialities = Specialities & ", "
                                     End If
-                                    Surgeon = Surgeon & IIf(IsDBNull(dt("SP_NAME")) = True, "", dt("SP_NAME"))
+                                    Specialities = Specialities & IIf(IsDBNull(drSpeciality("SP_NAME")) = True, "", drSpeciality("SP_NAME"))
                                 Next
                                 htmlstr.AppendLine("<tr>")
                                 htmlstr.AppendLine("<td style='width:25%;'>Surgery Date</td>")
@@ -467,11 +467,11 @@ SaveToHtml:
                                 End If
 
                                 htmlstr.AppendLine("</tr>")
-                                If Surgeon <> "" Then
+                                If Specialities <> "" Then
                                     htmlstr.AppendLine("<tr>")
                                     htmlstr.AppendLine("<td>Speciality</td>")
                                     htmlstr.AppendLine("<td>:</td>")
-                                    htmlstr.AppendLine("<td class='TableData'>" & Surgeon & "</td>")
+                                    htmlstr.AppendLine("<td class='TableData'>" & Specialities & "</td>")
                                     htmlstr.AppendLine("</tr>")
                                 End If
                                 htmlstr.AppendLine("<tr>")
@@ -501,9 +501,9 @@ SaveToHtml:
                                     htmlstr.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr("POSTOPER")) = True, "", dr("POSTOPER")) & "</td>")
                                     htmlstr.AppendLine("</tr>")
                                 End If
-                                Surgeon = ""
+                                Specialities = ""
                             End If
-                            PreSurgeon = dr("OTNOTE_CODE")
+                            PrevOtNoteCode = dr("OTNOTE_CODE")
                         Next
                         htmlstr.AppendLine("</table>")
                     End If
@@ -649,36 +649,36 @@ SaveToHtml2:
                 End If
                 If _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "ADVICE ON DISCHARGE" Then
                     If Val(_dt.Rows(0)("ds_slno").ToString) > 0 Then
-                        dtPresent = objDIscahrgeBLL.LoadDischargePrescription(Val(_dt.Rows(0)("ds_slno").ToString))
+                        dtPrescription = objDIscahrgeBLL.LoadDischargePrescription(Val(_dt.Rows(0)("ds_slno").ToString))
                     End If
                     RowCount = 0
-                    If Not dtPresent Is Nothing AndAlso dtPresent.Rows.Count > 0 Then
+                    If Not dtPrescription Is Nothing AndAlso dtPrescription.Rows.Count > 0 Then
                         HasPrescription = True
                         htmlstr.AppendLine("<div Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</div>")
                         If Not DischargeAdvicetable Is Nothing AndAlso DischargeAdvicetable.Fields.Count > 0 Then
                             htmlstr.AppendLine("<table id='tblproList'  cellspacing='0' cellpadding='2' style='" & DischargeAdvicetable.TableStyle & "'>")
                             htmlstr.AppendLine("<thead>")
                             htmlstr.AppendLine("      <tr style='" & DischargeAdvicetable.HeaderRowStyle & "' >")
-                            Dim DrPresc As PrintField
-                            For Each DrPresc In DischargeAdvicetable.Fields
-                                If DrPresc.Visible Then
-                                    htmlstr.AppendLine("        <th style='" & DrPresc.HeaderStyle & DischargeAdvicetable.HeaderDefaultCellStyle & "'>" & DrPresc.Title & "</th>")
+                            Dim PrescField As PrintField
+                            For Each PrescField In DischargeAdvicetable.Fields
+                                If PrescField.Visible Then
+                                    htmlstr.AppendLine("        <th style='" & PrescField.HeaderStyle & DischargeAdvicetable.HeaderDefaultCellStyle & "'>" & PrescField.Title & "</th>")
                                 End If
                             Next
                             htmlstr.AppendLine("      </tr>")
                             htmlstr.AppendLine("     </thead>")
                             htmlstr.AppendLine("     <tbody >")
-                            For Each dr As DataRow In dtPresent.Rows
+                            For Each dr As DataRow In dtPrescription.Rows
                                 RowCount = RowCount + 1
                                 htmlstr.AppendLine("<tr style='" & DischargeAdvicetable.ItemRowStyle & "' >")
                                 Dim ismulti As Boolean
-                                dtTemp = New DataTable
+                                dtMultiDose = New DataTable
 
-                                dtTemp = PrescBLL.GetDischargeMedicineMultiDosageDt(IpNo, Val(_dt.Rows(0)("ds_slno").ToString), dr("itemcode"))
+                                dtMultiDose = PrescBLL.GetDischargeMedicineMultiDosageDt(IpNo, Val(_dt.Rows(0)("ds_slno").ToString), dr("itemcode"))
                                 Dim strMultiDosage As String = ""
                                 Dim strMultiFreq As String = ""
                                 ismulti = True
-                                For Each dr2 As DataRow In dtTemp.Rows
+                                For Each dr2 As DataRow In dtMultiDose.Rows
 
                                     If Not (Val(dr2("ItemMultiDose")) > 0) Then
                                         ismulti = False
@@ -744,7 +744,7 @@ SaveToHtml2:
                             htmlstr.AppendLine("     </table>")
 
 
-                        ElseIf dtPresent.Rows.Count > 0 Then
+                        ElseIf dtPrescription.Rows.Count > 0 Then
 
                             htmlstr.AppendLine("<table class='TableData  TableDataHover' style='width:100%;' >")
                             htmlstr.AppendLine("<tr>")
@@ -757,7 +757,7 @@ SaveToHtml2:
                             htmlstr.AppendLine("<td class='TableHead DisQuantity'>Quantity</td>")
                             htmlstr.AppendLine("<td class='TableHead DisRemarks'>Remarks</td>")
                             htmlstr.AppendLine("</tr>")
-                            For Each dr As DataRow In dtPresent.Rows
+                            For Each dr As DataRow In dtPrescription.Rows
                                 RowCount = RowCount + 1
                                 htmlstr.AppendLine("<tr>")
                                 htmlstr.AppendLine("<td class='DisSlNo'>" & RowCount & "</td>")
@@ -768,13 +768,13 @@ SaveToHtml2:
 
                                 End If
                                 If dr("MultiDoseMark") = "Y" Then
-                                    dtTemp = New DataTable
+                                    dtMultiDose = New DataTable
 
-                                    dtTemp = PrescBLL.GetDischargeMedicineMultiDosageDt(IpNo, Val(_dt.Rows(0)("ds_slno").ToString), dr("itemcode"))
+                                    dtMultiDose = PrescBLL.GetDischargeMedicineMultiDosageDt(IpNo, Val(_dt.Rows(0)("ds_slno").ToString), dr("itemcode"))
                                     Dim strMultiDosage As String = ""
                                     Dim strMultiFreq As String = ""
                                     Dim ismulti As Boolean = True
-                                    For Each dr2 As DataRow In dtTemp.Rows
+                                    For Each dr2 As DataRow In dtMultiDose.Rows
 
                                         If Not (Val(dr2("ItemMultiDose")) > 0) Then
                                             ismulti = False
@@ -809,9 +809,7 @@ SaveToHtml2:
                         If Not HasPrescription Then
                             htmlstr.AppendLine("<div Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</div>")
                         End If
-                        Dim strvtl As String
-                        strvtl = _dt.Rows(0)("Dsc_advice").ToString
-                        htmlstr.AppendLine("<pre>" & strvtl & " </pre>")
+                        htmlstr.AppendLine("<pre>" & _dt.Rows(0)("Dsc_advice").ToString & " </pre>")
                     Else
                         Dim dtOtherAdvice As New DataTable
                         dtOtherAdvice = PrescBLL.LoadOtherAdvice(IpNo, Val(_dt.Rows(0)("ds_slno").ToString))
@@ -852,49 +850,49 @@ SaveToHtml2:
                     If _dt.Rows(0)("DSN_REVIEWDAYS").ToString <> "0" Then
                         If Not IsDBNull(_dt.Rows(0)("DSN_REVIEWTYPE")) Then
                             If _dt.Rows(0)("DSN_REVIEWTYPE").ToString() = 0 Then
-                                Frequencytype = "Days"
+                                ReviewPeriodType = "Days"
                             ElseIf _dt.Rows(0)("DSN_REVIEWTYPE").ToString() = 1 Then
-                                Frequencytype = "Weeks"
+                                ReviewPeriodType = "Weeks"
                             Else
-                                Frequencytype = "Months"
+                                ReviewPeriodType = "Months"
                             End If
                         End If
 
-                        If Frequencytype <> "" Then
-                            ReviewDesc = "" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & " after " & _dt.Rows(0)("DSN_REVIEWDAYS").ToString & " " & Frequencytype
+                        If ReviewPeriodType <> "" Then
+                            ReviewDesc = "" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & " after " & _dt.Rows(0)("DSN_REVIEWDAYS").ToString & " " & ReviewPeriodType
                         End If
                         htmlstr.AppendLine("<p style='text-align:left;'>" & ReviewDesc & " </p>")
                     End If
                 End If
                 If _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "DIET" Then
-                    Cal = ""
-                    CalType = Val(_dt.Rows(0)("DSN_DIABETIC").ToString)
-                    If CalType = 0 Then
-                        Cal = "Normal Diet,"
-                    ElseIf CalType = 1 Then
-                        Cal = "Diabetic Diet,"
-                    ElseIf CalType = 2 Then
-                        Cal = "CRF Diet,"
+                    DietDesc = ""
+                    DietType = Val(_dt.Rows(0)("DSN_DIABETIC").ToString)
+                    If DietType = 0 Then
+                        DietDesc = "Normal Diet,"
+                    ElseIf DietType = 1 Then
+                        DietDesc = "Diabetic Diet,"
+                    ElseIf DietType = 2 Then
+                        DietDesc = "CRF Diet,"
                     End If
                     If Not IsDBNull(_dt.Rows(0)("DSN_K")) AndAlso _dt.Rows(0)("DSN_K").ToString <> 0 Then
-                        Cal = Cal & _dt.Rows(0)("DSN_K").ToString & "(C) Calories,"
+                        DietDesc = DietDesc & _dt.Rows(0)("DSN_K").ToString & "(C) Calories,"
                     End If
                     If Not IsDBNull(_dt.Rows(0)("DSN_PROTIEN")) AndAlso _dt.Rows(0)("DSN_PROTIEN").ToString <> 0 Then
-                        Cal = Cal & _dt.Rows(0)("DSN_PROTIEN").ToString & " Protein,"
+                        DietDesc = DietDesc & _dt.Rows(0)("DSN_PROTIEN").ToString & " Protein,"
                     End If
                     If Not IsDBNull(_dt.Rows(0)("DSN_SALT")) AndAlso _dt.Rows(0)("DSN_SALT").ToString <> 0 Then
-                        Cal = Cal & _dt.Rows(0)("DSN_SALT").ToString & "(gms) Salt,"
+                        DietDesc = DietDesc & _dt.Rows(0)("DSN_SALT").ToString & "(gms) Salt,"
                     End If
                     If Not IsDBNull(_dt.Rows(0)("DSN_cals")) AndAlso _dt.Rows(0)("DSN_cals").ToString <> 0 Then
-                        Cal = Cal & _dt.Rows(0)("DSN_cals").ToString & "(meqv) Potassium,"
+                        DietDesc = DietDesc & _dt.Rows(0)("DSN_cals").ToString & "(meqv) Potassium,"
                     End If
                     If Not IsDBNull(_dt.Rows(0)("DSN_fluids")) AndAlso _dt.Rows(0)("DSN_fluids").ToString <> 0 Then
-                        Cal = Cal & _dt.Rows(0)("DSN_fluids").ToString & "(Ltrs) Fluids"
+                        DietDesc = DietDesc & _dt.Rows(0)("DSN_fluids").ToString & "(Ltrs) Fluids"
                     End If
 
-                    If Not Cal = "" Then
+                    If Not DietDesc = "" Then
                         htmlstr.AppendLine("<div Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</div>")
-                        htmlstr.AppendLine("<p style='width:500px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & Cal & " </p>")
+                        htmlstr.AppendLine("<p style='width:500px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & DietDesc & " </p>")
                     End If
                 End If
                 If _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "OTHER INVESTIGATIONS" Then
@@ -923,10 +921,9 @@ SaveToHtml2:
                     Dim FileBLL As New DischargeSummaryBLL
                     Dim pfbll As New PatientFileBLL
                     Dim SetBll As New SettingsBLL
-                    Dim patientFolder As String = ""
-                    Dim Str As New StringBuilder
+                    Dim ImageHtml As New StringBuilder
                     Dim PtNo As String = _dt.Rows(0)("pt_no") & ""
-                    Dim dtEpisode As DataTable
+                    Dim dtScanPath As DataTable
                     Dim FolderPath As String
 
                     hospset = SetBll.GetHospitalSettings
@@ -941,26 +938,25 @@ SaveToHtml2:
                         patientFileFolder = patientFileFolder & "/"
                     End If
                     FolderPath = patientFileFolder & PtNo & "/"
-                    patientFolder = PtNo & "/"
                     dt = FileBLL.Loadfile(PtNo, hdnDsslno.Value)
-                    dtEpisode = pfbll.GetScannedFilePath(PtNo)
+                    dtScanPath = pfbll.GetScannedFilePath(PtNo)
 
-                    If dtEpisode.Rows.Count > 0 Then
-                        If Not IsDBNull(dtEpisode.Rows(0)("SFC_HTTPPATH")) Then
-                            hospset.WebImagePath = IIf(IsDBNull(dtEpisode.Rows(0)("SFC_HTTPPATH")), "", dtEpisode.Rows(0)("SFC_HTTPPATH"))
+                    If dtScanPath.Rows.Count > 0 Then
+                        If Not IsDBNull(dtScanPath.Rows(0)("SFC_HTTPPATH")) Then
+                            hospset.WebImagePath = IIf(IsDBNull(dtScanPath.Rows(0)("SFC_HTTPPATH")), "", dtScanPath.Rows(0)("SFC_HTTPPATH"))
                         End If
                     End If
                     If dt.Select("FileType='Image'").Length > 0 Then
-                        Str.AppendLine("<div Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</div>")
+                        ImageHtml.AppendLine("<div Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</div>")
                     End If
-                    Str.AppendLine("<div>")
+                    ImageHtml.AppendLine("<div>")
                     For Each dr As DataRow In dt.Rows
                         If dr("FileType") = "Image" Then
-                            Str.AppendLine("<img src='" & hospset.WebImagePath & "/" & FolderPath & "/" & dr("FTPFILENAME") & "' alt='' /> <br/>")
+                            ImageHtml.AppendLine("<img src='" & hospset.WebImagePath & "/" & FolderPath & "/" & dr("FTPFILENAME") & "' alt='' /> <br/>")
                         End If
                     Next
-                    Str.AppendLine("</div>")
-                    htmlstr.AppendLine(Str.ToString)
+                    ImageHtml.AppendLine("</div>")
+                    htmlstr.AppendLine(ImageHtml.ToString)
                 End If
                 If NewHtmlModes And _dtTemplate.Rows(ij)("DTC_DESC").ToString.ToUpper = "LABRESULTS" Then
                     htmlstr.AppendLine("<div id='divDsLabResults' >")
@@ -977,9 +973,9 @@ SaveToHtml2:
                 End If
 
                 If _dtTemplate.Rows(ij)("DTC_NEW") = "Y" Or _dtTemplate.Rows(ij)("DTC_NEW") = "S" Then
-                    Dim DtcDescription As String = ""
-                    DtcDescription = _dtTemplate.Rows(ij)("DTC_DBCOLUMNNAME")
-                    DtcDescription = DtcDescription.ToUpper
+                    Dim DtcColumnName As String = ""
+                    DtcColumnName = _dtTemplate.Rows(ij)("DTC_DBCOLUMNNAME")
+                    DtcColumnName = DtcColumnName.ToUpper
                     If newnotes Then
                         If Not IsNothing(dtNewNotes) AndAlso dtNewNotes.Rows.Count > 0 Then
 
@@ -993,9 +989,9 @@ SaveToHtml2:
                             Next
                         End If
                     Else
-                        If Not _dt Is Nothing AndAlso _dt.Rows.Count > 0 AndAlso _dt.Rows(0)(DtcDescription).ToString.Trim <> "" Then
+                        If Not _dt Is Nothing AndAlso _dt.Rows.Count > 0 AndAlso _dt.Rows(0)(DtcColumnName).ToString.Trim <> "" Then
                             htmlstr.AppendLine("<div Class='DisHead'>" & _dtTemplate.Rows(ij)("DTC_DISPLAYDESCRPT") & "</div>")
-                            htmlstr.AppendLine("<pre>" & _dt.Rows(0)(DtcDescription).ToString & " </pre>")
+                            htmlstr.AppendLine("<pre>" & _dt.Rows(0)(DtcColumnName).ToString & " </pre>")
                         End If
                     End If
                 End If
