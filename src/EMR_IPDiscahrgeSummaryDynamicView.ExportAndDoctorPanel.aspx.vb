@@ -32,12 +32,12 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
     Public Sub ExportToWord()
         Try
             If Request("DocDownload") = "Y" Then
-                Dim DownloadPdf As String
+                Dim DocFileName As String
                 Dim dischargeSummaryPdf As New PDFGenerator()
                 dischargeSummaryPdf.SourceHtmlString = Me.DivDischarge.InnerHtml
                 ' This branch also names the download with a .doc extension.
-                DownloadPdf = "DischargeSummary_" & Request("Pt_No") & ".doc"
-                dischargeSummaryPdf.GenerateAndDownloadPdf(DownloadPdf, True, False)
+                DocFileName = "DischargeSummary_" & Request("Pt_No") & ".doc"
+                dischargeSummaryPdf.GenerateAndDownloadPdf(DocFileName, True, False)
 
             Else
                 Dim fileName As String = "DischargeSummary_" & Request("Pt_No") & ".doc"
@@ -69,9 +69,8 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
 
     Public Sub LoadDepartmentPanel(ByVal pTableList As PrintTableList, ByVal pTable As PrintTable, ByVal _dtDoctors As DataTable, ByVal sPanelOrder As String, ByVal _EntryMode As String, ByRef _dsPanel As System.Text.StringBuilder, ByVal sDeptSettingsOnly As String)
-        Dim sName As String = "", sAsstName As String = "", sSpecialization As String = "", OldSpecialization As String = "", _MainSpecialization As String = ""
+        Dim sName As String = "", sSpecialization As String = "", OldSpecialization As String = "", _MainSpecialization As String = ""
         Dim Tr As DataRow
-        Dim colCount As Integer = 0
         ' Any exception in this method is swallowed. _dsPanel is then left holding whatever HTML
         ' was appended before the failure.
         Try
@@ -208,7 +207,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                     End Select
                                                 End If
                                             Next
-                                            colCount = 1
                                         End If
                                     Next
                                 End If
@@ -281,7 +279,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                                     End Select
                                                 End If
                                             Next
-                                            sAsstName = 1
 
                                         End If
 
@@ -326,11 +323,11 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
     ''' </summary>
     <WebMethod()>
     Public Shared Function SavePrintcount(dsslno As String) As String
-        Dim _dsdoctor As New DischargeSummaryBLL
-        Dim print As Integer
+        Dim objDSBLL As New DischargeSummaryBLL
+        Dim printCount As Integer
         Try
-            print = _dsdoctor.GetdischargePrintCount(dsslno)
-            If _dsdoctor.UpdatedischargePrintCopy(dsslno, print) Then
+            printCount = objDSBLL.GetdischargePrintCount(dsslno)
+            If objDSBLL.UpdatedischargePrintCopy(dsslno, printCount) Then
                 Return True
             End If
             Return "Failed"

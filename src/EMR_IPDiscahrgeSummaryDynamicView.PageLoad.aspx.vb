@@ -9,9 +9,8 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Dim oPRegInfo As New DataTable
         Dim sResultQuery As String = ""
         Dim oGenFunction As New GenFunction
-        Dim dtIpNo As New DataTable
-        Dim IpNo As String = ""
-        Dim dtDisPatInfo As New DataTable
+        Dim dtPatient As New DataTable
+        Dim dtDischargeDate As New DataTable
         Dim oIPDischargeBLL As New IPDischargeBLL
         Try
             sResultQuery = ""
@@ -71,7 +70,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 Else
                     sResultQuery = sResultQuery & "<td><strong></strong></td>"
                 End If
-                If DtathDate <> #12:00:00 AM# Then
+                If DtathDate <> Date.MinValue Then
                     sResultQuery = sResultQuery & "</tr>"
 
                     ' ----------------------------- 4 Start Row -----------------------------
@@ -92,12 +91,12 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                 sResultQuery = sResultQuery & " <tr>"
 
-                If DtathDate <> #12:00:00 AM# Then
+                If DtathDate <> Date.MinValue Then
                     sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'></td>"
 
                 End If
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5' class='style1'></td>"
-                If DtathDate = #12:00:00 AM# Then
+                If DtathDate = Date.MinValue Then
                     If Not IsDBNull(oInPatientInfo.Rows(0)("address2")) Then
                         sResultQuery = sResultQuery & "<td colspan='3' ><strong>" & System.Web.HttpUtility.HtmlEncode(oInPatientInfo.Rows(0)("address2") & IIf(oInPatientInfo.Rows(0)("address3") = "", "", "," & oInPatientInfo.Rows(0)("address3"))) & "</strong></td>"
                     Else
@@ -127,7 +126,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
 
                 Dim oPatientBLL As New PatientBLL
-                dtIpNo = oPatientBLL.GetPatientList("PT_NO='" + Request("Pt_No").ToString.Replace("'", "''") + "'")
+                dtPatient = oPatientBLL.GetPatientList("PT_NO='" + Request("Pt_No").ToString.Replace("'", "''") + "'")
 
                 sResultQuery = sResultQuery & "<tr>"
                 sResultQuery = sResultQuery & "<td bgcolor='#F5F5F5'></td>"
@@ -136,10 +135,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                 If Not IsDBNull(oInPatientInfo.Rows(0)("DischargeDate")) Then
                     sResultQuery = sResultQuery & "<td><strong>" + oGenFunction.GetDateString(CDate(oInPatientInfo.Rows(0)("DischargeDate")), "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
                 Else
-                    dtDisPatInfo = oIPDischargeBLL.GetDischargeDate(Request("Pt_No").ToString, oInPatientInfo.Rows(0)("IP_NO").ToString, "", "", "")
-                    If Not dtDisPatInfo Is Nothing Then
-                        If Not IsDBNull(dtDisPatInfo.Rows(0)("disdate")) Then
-                            sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(CDate(dtDisPatInfo.Rows(0)("disdate")), "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
+                    dtDischargeDate = oIPDischargeBLL.GetDischargeDate(Request("Pt_No").ToString, oInPatientInfo.Rows(0)("IP_NO").ToString, "", "", "")
+                    If Not dtDischargeDate Is Nothing Then
+                        If Not IsDBNull(dtDischargeDate.Rows(0)("disdate")) Then
+                            sResultQuery = sResultQuery + "<td><strong>" + oGenFunction.GetDateString(CDate(dtDischargeDate.Rows(0)("disdate")), "dd/MM/yyyy hh:mm:ss tt") + "</strong></td>"
                         Else
                             sResultQuery = sResultQuery & "<td><strong></strong></td>"
                         End If

@@ -9,12 +9,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
     Public Function GenarateIpPatientInfo(Optional ByRef DtathDate As DateTime = Nothing, Optional AprvDateAsDisDate As Boolean = False) As String
         Dim IPbll As New InPatientBLL
-        Dim ds As New DataTable
         Dim dtIpDetail As New DataTable
         Dim PatInfo As String = ""
         Dim genfunc As New GenFunction
-        Dim ipDetail As New DataTable
-        Dim NStatBedNo As String = ""
+        Dim dtAdmissions As New DataTable
         Dim DsIpDischarge As New DataTable
         Dim IpdBLL As New IPDischargeBLL
         Try
@@ -34,10 +32,10 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     dtIpDetail = IPbll.GetInPatientInfo(hidIpNo.Value)
                     PatInfo += "<td><strong>" & HttpUtility.HtmlEncode(Request("Pt_No").ToString()) & "</strong></td>"
                 Else
-                    ipDetail = IPbll.GetPatientAdmissonsList(Request("Pt_No"))
+                    dtAdmissions = IPbll.GetPatientAdmissonsList(Request("Pt_No"))
                 End If
-                If ipDetail.Rows.Count > 0 Then
-                    dtIpDetail = IPbll.GetInPatientInfo(ipDetail.Rows(0)("IP_NO").ToString)
+                If dtAdmissions.Rows.Count > 0 Then
+                    dtIpDetail = IPbll.GetInPatientInfo(dtAdmissions.Rows(0)("IP_NO").ToString)
                     PatInfo += "<td><strong>" & HttpUtility.HtmlEncode(Request("Pt_No").ToString()) & "</strong></td>"
                 End If
             Else

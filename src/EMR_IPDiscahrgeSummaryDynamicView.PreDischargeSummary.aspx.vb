@@ -18,16 +18,11 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
         Dim strBuilder As New StringBuilder
         strBuilder.Append("")
         Dim Diagnosis, dtPrev As New DataTable
-        Dim ObjDoctor As New DoctorBLL
-        Dim PatientAddress As String = ""
         Dim Criteria As New Criteria
         Dim ObjBllDoc As New DoctorBLL()
-        Dim ObjdtData, dtDoctor, dtSurgery, dtStaff As New DataTable
-        Dim isfinalDiagnosis As Boolean = False
+        Dim ObjdtData, dtDoctor, dtSurgery, dtPrescription As New DataTable
+        Dim isPrescriptionShown As Boolean = False
         Dim i As Integer
-        Dim WitnessSigImage As Boolean = False
-        Dim WitnessSigName As String = ""
-        Dim WitnessSigString As String = ""
         Dim HospNAme As String = ""
         Dim HospitalAddress1 As String = ""
         Dim Cvslno As String = ""
@@ -37,7 +32,6 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
         Dim dtClinicalDataPD As New DataTable
         Dim dt As DataTable
         Dim CurrentDate As DateTime
-        Dim MohFidsId As String = ""
         Dim objPrescriptionBLL As New IPPrescriptionBLL
         Dim objIpdiagnosis As New IpDiagnosisBLL
         Try
@@ -45,7 +39,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
             CurrentDate = DateTime.Now
             ' The consultation supplies OpnKey and the free-text other diagnosis, advice and
             ' investigation fields used later.
-            objIPConsultDto = objIPConsultBLL.GetIPConsultation(Request.Item("IPNo"), Request.Item("pt_no"), Request.Item("DoCode"), CurrentDate, "", "", #12:00:00 AM#)
+            objIPConsultDto = objIPConsultBLL.GetIPConsultation(Request.Item("IPNo"), Request.Item("pt_no"), Request.Item("DoCode"), CurrentDate, "", "", Date.MinValue)
 
             dtResult = objHospitalBLL.RetrieveAsDt()
             ' Only the first hospital row is used for the header. An empty table throws here and
@@ -245,16 +239,16 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
 
             If Not IsDBNull(objIPConsultDto.IPOthrDiagnosis) AndAlso Not objIPConsultDto.IPOthrDiagnosis = "" Then
                 strBuilder.AppendLine("<table border='0' id='TblOtherInvestigation'  width='100%' cellpadding='2' cellspacing='5'>")
-                ' isfinalDiagnosis is only set to True inside the medicine loop further down, so
+                ' isPrescriptionShown is only set to True inside the medicine loop further down, so
                 ' at this point it is always False and the Other Diagnosis heading is always
                 ' written.
-                If Not isfinalDiagnosis Then
+                If Not isPrescriptionShown Then
                     strBuilder.AppendLine("<tr style='height:20px'>")
                     strBuilder.AppendLine("<th Class='DisHead' colspan='5'>Other Diagnosis</th>")
                     strBuilder.AppendLine("</tr>")
                 End If
                 strBuilder.AppendLine("<tr style='height:30px'>")
-                strBuilder.AppendLine("<td style='width:200px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & HttpUtility.HtmlEncode(objIPConsultDto.IPOthrDiagnosis.ToString()) & " </td>")
+                strBuilder.AppendLine("<td style='width:200px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & HttpUtility.HtmlEncode(objIPConsultDto.IPOthrDiagnosis) & " </td>")
 
                 strBuilder.AppendLine("</tr>")
 
@@ -365,16 +359,16 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
 
                 ' Prescriptions are looked up for the current encounter first. Previous
                 ' prescriptions for this admission are used only when that lookup returns no rows.
-                dtStaff = objPrescriptionBLL.LoadPrescription(objIPConsultDto.OpnKey, "", Request("CvSlno"), Request("TrSlno"), "", "N", "N")
-                If dtStaff IsNot Nothing AndAlso dtStaff.Rows.Count = 0 Then
-                    dtStaff = objPrescriptionBLL.LoadPreviousPrescription(Request("pt_no"), Request("Docode"), Nothing, Request("IpNo"), False)
+                dtPrescription = objPrescriptionBLL.LoadPrescription(objIPConsultDto.OpnKey, "", Request("CvSlno"), Request("TrSlno"), "", "N", "N")
+                If dtPrescription IsNot Nothing AndAlso dtPrescription.Rows.Count = 0 Then
+                    dtPrescription = objPrescriptionBLL.LoadPreviousPrescription(Request("pt_no"), Request("Docode"), Nothing, Request("IpNo"), False)
                 End If
             Else
-                dtStaff = objPrescriptionBLL.LoadPreviousPrescription(Request("pt_no"), Request("Docode"), Nothing, Request("IpNo"), False)
+                dtPrescription = objPrescriptionBLL.LoadPreviousPrescription(Request("pt_no"), Request("Docode"), Nothing, Request("IpNo"), False)
             End If
             i = 0
-            If dtStaff.Rows.Count > 0 Then
-                If dtStaff.Rows.Count > 0 Then
+            If dtPrescription.Rows.Count > 0 Then
+                If dtPrescription.Rows.Count > 0 Then
                     strBuilder.AppendLine("<table class='TableData ' style='width:100%;'>")
                     strBuilder.AppendLine("<tr style='height:20px'>")
                     strBuilder.AppendLine("<th Class='DisHead'>Advices</th>")
@@ -389,7 +383,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     strBuilder.AppendLine("<td class='TableHead'>Remarks</td>")
                     strBuilder.AppendLine("</tr>")
                 End If
-                For Each dritem As DataRow In dtStaff.Rows
+                For Each dritem As DataRow In dtPrescription.Rows
                     i = i + 1
                     strBuilder.AppendLine("<tr>")
                     strBuilder.AppendLine("<td class='TableData'>" & i & "</td>")
@@ -405,7 +399,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                     strBuilder.AppendLine("<td class='TableData'>" & HttpUtility.HtmlEncode(Convert.ToString(dritem("Remarks"))) & "</td>")
 
                     strBuilder.AppendLine("</tr>")
-                    isfinalDiagnosis = True
+                    isPrescriptionShown = True
 
                 Next
                 strBuilder.AppendLine("</Table>")
@@ -414,29 +408,29 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 If Not IsDBNull(objIPConsultDto.IPOthrAdvice) AndAlso Not objIPConsultDto.IPOthrAdvice = "" Then
                     strBuilder.AppendLine("<table border='0' id='TblOtherAdvice'  width='100%' cellpadding='2' cellspacing='5'>")
                     ' This block runs only after the medicine loop has run at least once, which
-                    ' sets isfinalDiagnosis to True, so this heading row is not written here.
-                    If Not isfinalDiagnosis Then
+                    ' sets isPrescriptionShown to True, so this heading row is not written here.
+                    If Not isPrescriptionShown Then
                         strBuilder.AppendLine("<tr style='height:20px'>")
                         strBuilder.AppendLine("<th Class='DisHead' colspan='5'>Other Advices</th>")
                         strBuilder.AppendLine("</tr>")
                     End If
                     strBuilder.AppendLine("<tr style='height:30px'>")
-                    strBuilder.AppendLine("<td style='width:200px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & HttpUtility.HtmlEncode(objIPConsultDto.IPOthrAdvice.ToString()) & " </td>")
+                    strBuilder.AppendLine("<td style='width:200px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & HttpUtility.HtmlEncode(objIPConsultDto.IPOthrAdvice) & " </td>")
 
                     strBuilder.AppendLine("</tr>")
                     strBuilder.AppendLine("</Table>")
                 End If
                 If Not IsDBNull(objIPConsultDto.IPOthrInvestigation) AndAlso Not objIPConsultDto.IPOthrInvestigation = "" Then
                     strBuilder.AppendLine("<table border='0' id='TblOtherInvestigation'  width='100%' cellpadding='2' cellspacing='5'>")
-                    ' As with Other Advices, isfinalDiagnosis is already True here, so this
+                    ' As with Other Advices, isPrescriptionShown is already True here, so this
                     ' heading row is not written.
-                    If Not isfinalDiagnosis Then
+                    If Not isPrescriptionShown Then
                         strBuilder.AppendLine("<tr style='height:20px'>")
                         strBuilder.AppendLine("<th Class='DisHead' colspan='5'>Other Investigation</th>")
                         strBuilder.AppendLine("</tr>")
                     End If
                     strBuilder.AppendLine("<tr style='height:30px'>")
-                    strBuilder.AppendLine("<td style='width:200px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & HttpUtility.HtmlEncode(objIPConsultDto.IPOthrInvestigation.ToString()) & " </td>")
+                    strBuilder.AppendLine("<td style='width:200px;text-align:justify;white-space: pre-wrap;word-break: break-word;'>" & HttpUtility.HtmlEncode(objIPConsultDto.IPOthrInvestigation) & " </td>")
 
                     strBuilder.AppendLine("</tr>")
 
@@ -454,10 +448,10 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
             ' DivDischarge without this summary.
             DivDischarge.InnerHtml = strBuilder.ToString
         Catch ex As Exception
-            Dim IObj As GenFunction = New GenFunction()
+            Dim objGenFun As GenFunction = New GenFunction()
             ' The exception is logged with the method name and raw URL and not rethrown, so the
             ' page renders without an error message.
-            IObj.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
 
 

@@ -22,27 +22,23 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
 
 
     Private Sub LoadPreviousDischarges()
-        Dim DischargeNursing As New DischargeSummaryBLL
-        Dim HosBLL As New HospitalBLL
-        Dim dtContact As New DataTable()
         Dim sHTML As String = ""
         Dim dtPrevDis As New DataTable()
         Dim obj_GenFun As New GenFunction
         Dim obj_DischargeSum As New DischargeSummaryBLL
-        Dim _Class As String = ""
+        Dim _DataAttrs As String = ""
         Dim count As Integer = 0
-        Dim obj As New GenFunction
         Try
-            dtPrevDis = DischargeNursing.GetPreviousDischarges(Request("Pt_No"), Request("DoCode"))
+            dtPrevDis = obj_DischargeSum.GetPreviousDischarges(Request("Pt_No"), Request("DoCode"))
 
             sHTML += "<ul id='tblPrevDisch' style='padding-left: 0px; margin-top: 0px;'>"
             For Each row In dtPrevDis.Rows
-                _Class = ""
-                _Class = _Class & " data-ipno=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("IP_NO")), "", row("IP_NO")))) & """"
-                _Class = _Class & " data-docode=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("do_code")), "", row("do_code")))) & """"
-                _Class += " data-admdate=""" & CDate(row("AdmitDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & """"
-                _Class = _Class & " data-disdate=""" & If(IsDBNull(row("DiscActualDate")), "", CDate(row("DiscActualDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & """"
-                _Class = _Class & " data-dsslno=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("DS_SLNO")), "", row("DS_SLNO")))) & """"
+                _DataAttrs = ""
+                _DataAttrs = _DataAttrs & " data-ipno=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("IP_NO")), "", row("IP_NO")))) & """"
+                _DataAttrs = _DataAttrs & " data-docode=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("do_code")), "", row("do_code")))) & """"
+                _DataAttrs += " data-admdate=""" & CDate(row("AdmitDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture) & """"
+                _DataAttrs = _DataAttrs & " data-disdate=""" & If(IsDBNull(row("DiscActualDate")), "", CDate(row("DiscActualDate")).ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)) & """"
+                _DataAttrs = _DataAttrs & " data-dsslno=""" & System.Web.HttpUtility.HtmlAttributeEncode(Convert.ToString(IIf(IsDBNull(row("DS_SLNO")), "", row("DS_SLNO")))) & """"
 
                 If Request("Call") <> "PREVLOAD" Then
                     If Not IsDBNull(dtPrevDis.Rows(0)("IP_NO")) Then
@@ -73,9 +69,9 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
 
                 If count = 0 Then
-                    sHTML += " <li class='MenuActive' " & _Class & "  style='height: 40px;'>"
+                    sHTML += " <li class='MenuActive' " & _DataAttrs & "  style='height: 40px;'>"
                 Else
-                    sHTML += " <li " & _Class & "  style='height: 40px;'>"
+                    sHTML += " <li " & _DataAttrs & "  style='height: 40px;'>"
                 End If
                 If Not IsDBNull(row("DiscActualDate")) Then
                     sHTML += "<div style='float: left; padding: 9px;box-sizing: border-box;width: 100px;'>"
@@ -98,7 +94,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
 
             IPDateSelDiv.InnerHtml = sHTML
         Catch ex As Exception
-            obj.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl(), ex, "", "")
+            obj_GenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl(), ex, "", "")
         End Try
     End Sub
 
@@ -106,11 +102,8 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
         Dim OBJ_INPAT As New InPatientBLL
         Dim DtInfo As New DataTable
         Dim dt_pinfo As New DataTable
-        Dim obj_discharge As IPDischargeBLL
         Dim _Name As String = ""
         Dim obj_GenFun As New GenFunction
-        Dim dt_info As New DataTable
-        Dim retsrt As String = ""
         Dim dt_discharge As New DataTable
         Dim obj_ipdischarge As New IPDischargeBLL
         Dim SurDate As Date
@@ -255,12 +248,12 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                 End If
                 Dim OTStr As String = ""
                 Dim dtotdate As New DataTable()
-                Dim OBJ_DISCH As New ClinicalSummaryBLL
-                dtotdate = OBJ_DISCH.GetSurgeryDetails(Request("IPno"), Request("Pt_no"), Request("DoCode"), "", Nothing)
+                Dim OBJ_CLINICAL As New ClinicalSummaryBLL
+                dtotdate = OBJ_CLINICAL.GetSurgeryDetails(Request("IPno"), Request("Pt_no"), Request("DoCode"), "", Nothing)
                 If dtotdate.Rows.Count > 0 Then
-                    Dim _CCode As String = ""
+                    Dim _OtNoteCode As String = ""
                     For Each drow As DataRow In dtotdate.Rows
-                        If _CCode <> drow("OTNOTE_CODE").ToString Then
+                        If _OtNoteCode <> drow("OTNOTE_CODE").ToString Then
                             If OTStr <> "" Then
                                 OTStr = OTStr & ", "
                             End If
@@ -268,7 +261,7 @@ Partial Class EMR_IPDiscahrgeSummaryDynamicView
                                 OTStr = OTStr & obj_GenFun.GetDateString(CDate(drow("OT_DATE")), "dd/MM/yyyy")
                             End If
                         End If
-                        _CCode = drow("OTNOTE_CODE")
+                        _OtNoteCode = drow("OTNOTE_CODE")
                     Next
 
                 End If
