@@ -1428,7 +1428,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     strPatInfo = PateintDetails("N")
                     If strPatInfo <> "" Then
                         Dim strArr As String() = Split(strPatInfo, "~")
-                        strHtmlTemplate = strHtmlTemplate.Replace("[PatID]", HttpUtility.HtmlEncode(strPt_No))
+                        strHtmlTemplate = strHtmlTemplate.Replace("[PatID]", HttpUtility.HtmlEncode(strPt_No.ToString()))
                         strHtmlTemplate = strHtmlTemplate.Replace("[PatGenAge]", strArr(0))
                         strHtmlTemplate = strHtmlTemplate.Replace("[PatName]", strArr(1))
                         strHtmlTemplate = strHtmlTemplate.Replace("[PatPhone]", strArr(2))
