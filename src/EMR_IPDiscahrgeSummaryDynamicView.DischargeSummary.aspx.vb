@@ -259,13 +259,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                     strHtmlTemplate = Server.HtmlDecode(reader.ReadToEnd())
                     reader.Close()
                 End If
-                Dim strPdfFormat As String = ""
                 If strHtmlTemplate.IndexOf("<!--PDFFORMAT=N-->") >= 0 Then
-                    strPdfFormat = "N"
-                Else
-                    strPdfFormat = "Y"
-                End If
-                If strPdfFormat = "N" Then
                     RunScript("$('#imgPdfPrint').hide();", True)
                     RunScript("$('#imgPrint').show();", True)
                     imgPdfPrint.Visible = False
@@ -1411,7 +1405,6 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
 
                 End If
                 If OldDischformats Or NewDischformats Then
-                    Dim strMConsultantDoctor As String = ""
 
                     strHtmlTemplate = strHtmlTemplate.Replace("[HospName]", strHospName)
                     strHtmlTemplate = strHtmlTemplate.Replace("[HospAdr1]", strHospadr1)
@@ -1455,7 +1448,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                         strHtmlTemplate = strHtmlTemplate.Replace("[SurgDate]", strArr(10))
                         strHtmlTemplate = strHtmlTemplate.Replace("[ConsultantQual]", strArr(11))
                     End If
-                    strHtmlTemplate = strHtmlTemplate.Replace("[MConsultantDoctor]", "Dr. " & strMConsultantDoctor)
+                    strHtmlTemplate = strHtmlTemplate.Replace("[MConsultantDoctor]", "Dr. ")
 
                     strHtmlTemplate = strHtmlTemplate.Replace("[RDate]", objGenFun.GetDateString(Date.Now, "dd/MM/yyyy"))
 

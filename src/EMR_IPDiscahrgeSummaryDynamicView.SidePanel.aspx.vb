@@ -26,7 +26,7 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
         Dim dtsurgery As New DataTable
         Dim multidoseOption As Boolean = False
 
-        Dim PrescriptionShown As Boolean = False
+        Dim isPrescriptionShown As Boolean = False
         Dim isDeathSummary As Boolean = False
 
 
@@ -1047,12 +1047,12 @@ Partial Public Class EMR_IPDiscahrgeSummaryDynamicView
                                 dscontent.AppendLine("<td class='TableData'>" & IIf(IsDBNull(dr1("dsn_Number")) = True OrElse dr1("dsn_Number") = 0, "", dr1("dsn_Number")) & "</td>")
                                 dscontent.AppendLine("<td class='TableData'>" & Server.HtmlEncode(dr1("Remarks").ToString) & "</td>")
                                 dscontent.AppendLine("</tr>")
-                                PrescriptionShown = True
+                                isPrescriptionShown = True
                             Next
                             dscontent.AppendLine("</Table>")
                         End If
                         If dtdischargepatient.Rows(0)("Dsc_advice").ToString.Trim <> "" Then
-                            If PrescriptionShown = False Then
+                            If isPrescriptionShown = False Then
                                 dscontent.AppendLine("<p Class='DisHead' colspan='5'>" & dtnewDsheading.Rows(i)("DTC_DISPLAYDESCRPT") & "</p>")
 
                             End If
